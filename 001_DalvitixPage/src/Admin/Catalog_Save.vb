@@ -1,0 +1,91 @@
+Imports Dalvitix.Common
+Imports Dalvitix.Core
+
+Namespace Admin
+''' <summary>
+''' Saves the catalog edit form. Each posted id pairs with the title at the same index, and id 0
+''' means a new catalog.
+''' </summary>
+Public Class Catalog_Save
+    Inherits BasePage
+
+    Public Overrides Sub ProcessRequest(ByVal context As System.Web.HttpContext)
+
+        System_Initialize()
+
+        CheckLogin(True)
+
+        Dim catalogs As New List(Of Catalog)
+
+        context.Session("succeedtip") = "分类已修改"
+
+        If Not IsNothing(context.Request.Form.GetValues("id")) Then
+
+            Dim ids As String = context.Request.Form("id")
+            Dim titles As String = context.Request.Form("title")
+            Dim dd As New Dictionary(Of Integer, String)
+            Dim id() As String = ids.Split(",".ToCharArray)
+            ' The title array needs at least as many entries as the id array.
+            Dim title() As String = titles.Split(",".ToCharArray)
+
+            For i As Integer = 0 To id.Length - 1
+                ' A repeated id makes Dictionary.Add throw, so at most one new (id 0) row is
+                ' accepted per request.
+                dd.Add(CInt(id(i)), Trim(title(i)))
+            Next
+
+            For Each v As Integer In dd.Keys
+
+                If v = 0 Then
+                    Dim cat As Catalog = Container.NewCatalog
+
+                    ' An empty title for a new catalog is silently ignored.
+                    If Not String.IsNullOrEmpty(dd(v)) Then
+                        If IsNothing(Container.Catalogs(dd(v), False)) Then
+                            cat.Name = dd(v)
+                            Container.GetCatalogList.Insert(cat)
+                            context.Session("succeedtip") = "分类已添加"
+                        Else
+                            context.Session("warntip") = "分类已存在"
+                            context.Session("succeedtip") = ""
+                            context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+                        End If
+                    End If
+                Else
+                    Dim cat As Catalog = Container.Catalogs(v)
+
+                    For Each ca As Catalog In Container.Catalogs
+                        ' A name clash with any other catalog sends the user back. The redirect
+                        ' ends the request before SaveCatalog runs.
+                        If ca.ID <> v And String.Compare(ca.Name, dd(v)) = 0 Then
+                            context.Session("warntip") = "分类名称重复"
+                            context.Session("succeedtip") = ""
+                            context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+                        End If
+                    Next
+
+                    ' An empty title keeps the old name, but the catalog is still recounted.
+                    If Not String.IsNullOrEmpty(dd(v)) Then
+                        cat.Name = dd(v)
+                        cat.ModifiTime = Date.Now
+                    End If
+                    catalogs.Add(cat)
+                End If
+            Next
+
+        End If
+
+        ' Only existing catalogs are recounted and saved here. A new catalog was already inserted
+        ' above.
+        SaveCatalog(CountCatalogs(catalogs))
+
+        SaveModules(BuildModules(New Guid() {Container.Modules("catalogs").GUID}))
+
+        System_Terminate()
+
+        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+
+    End Sub
+
+End Class
+End Namespace

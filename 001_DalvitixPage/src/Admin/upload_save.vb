@@ -1,0 +1,67 @@
+Imports System.Web
+
+Imports Dalvitix.Common
+Imports Dalvitix.Core
+
+Namespace Admin
+Public Class Upload_Save
+    Inherits BasePage
+
+    Public Overrides Sub ProcessRequest(ByVal context As HttpContext)
+        System_Initialize()
+
+        '检测用户是否登陆
+        CheckLogin(True)
+
+        If Not IsNothing(context.Request.Form.GetValues("upload_info_id")) Then
+
+            Dim u As Upload = Container.GetUploadList.Load(CInt(context.Request.Form("upload_info_id")))
+            Dim p As Upload = Nothing
+            Dim t As Upload = Nothing
+
+            If u.ParentGUID <> Guid.Empty Then
+                p = Container.GetUploadList.Load(u.ParentGUID)
+            End If
+
+            If u.ThumbGUID <> Guid.Empty Then
+                t = Container.GetUploadList.Load(u.ThumbGUID)
+            End If
+
+
+            If Not IsNothing(context.Request.Form.GetValues("upload_info_name")) Then
+                u.Name = Trim(context.Request.Form("upload_info_name"))
+                If Not IsNothing(p) Then
+                    p.Name = Trim(context.Request.Form("upload_info_name"))
+                End If
+                If Not IsNothing(t) Then
+                    t.Name = Trim(context.Request.Form("upload_info_name"))
+                End If
+            End If
+
+            If Not IsNothing(context.Request.Form.GetValues("upload_info_intro")) Then
+                u.Intro = Trim(context.Request.Form("upload_info_intro"))
+                If Not IsNothing(p) Then
+                    p.Intro = Trim(context.Request.Form("upload_info_intro"))
+                End If
+                If Not IsNothing(t) Then
+                    t.Intro = Trim(context.Request.Form("upload_info_intro"))
+                End If
+            End If
+
+            Container.GetUploadList.Update(u.GUID, u)
+            If Not IsNothing(p) Then
+                Container.GetUploadList.Update(p.GUID, p)
+            End If
+            If Not IsNothing(t) Then
+                Container.GetUploadList.Update(t.GUID, t)
+            End If
+        End If
+
+
+        context.Session("succeedtip") = "附件信息修改成功"
+        System_Terminate()
+        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+
+    End Sub
+End Class
+End Namespace

@@ -1,0 +1,132 @@
+Imports Antlr.StringTemplate
+Imports Dalvitix.Common
+Imports Dalvitix.Core
+
+Namespace Content
+
+    ''' <summary>
+    ''' Shows one published gallery chosen by "id" or "guid", with a page of thumbnails and its
+    ''' comments.
+    ''' </summary>
+    Public Class Gallery_Single
+        Inherits BasePage
+
+        Public Overrides Sub ProcessRequest(ByVal context As System.Web.HttpContext)
+
+            System_Initialize()
+
+            CompressionPage()
+
+            CheckLogin(False)
+
+            Utility.Current.Trace.Write("进入gallery single处理程序")
+            Dim stg As StringTemplate = ThemeSTG.GetInstanceOf("page")
+            Dim list As GalleryList = Container.GetGalleryList
+            Dim atpl As StringTemplate
+            Dim gallery As Gallery = Nothing
+            Dim adt As New Dictionary(Of String, Object)
+            adt.Add("Status", PostStatus.published)
+            ' Text after "#" is dropped and "id" wins over "guid". Malformed values throw from
+            ' CInt or the Guid constructor. With neither value, only the status filter applies.
+            If context.Request.QueryString("id") IsNot Nothing Then
+                adt.Add("ID", CInt(context.Request.QueryString("id").Split("#")(0)))
+            ElseIf context.Request.QueryString("guid") IsNot Nothing Then
+                adt.Add("GUID", New System.Guid(context.Request.QueryString("guid").Split("#")(0)))
+            End If
+
+            Dim uphs As New List(Of Dictionary(Of String, Object))
+            atpl = ThemeSTG.GetTemplateDefinition("gallery_single")
+
+            Dim hs As New Dictionary(Of String, Object)
+
+            If list.List(adt) Then
+                gallery = list.Items(0)
+                ' A missing "commentspage" converts to 0. A non-numeric one throws
+                ' InvalidCastException.
+                gallery.GetComments(CInt(context.Request.QueryString("commentspage")))
+                gallery.Content = gallery.Content
+                If Container.Config("SITE_COMMENT_CLOSE").Value Then gallery.IsClose = True
+
+
+                gallery.GetUploads(CInt(context.Request.QueryString("thumbspage")), 0, Nothing)
+
+                Dim odd As Boolean = False
+                For Each img As Upload In gallery.UploadList.Items
+                    Dim ori As Upload = Container.GetUploadList.Load(img.ParentGUID)
+                    Dim hsup As New Dictionary(Of String, Object)
+                    hsup.Add("id", img.ID)
+                    hsup.Add("odd", odd)
+                    hsup.Add("url", img.Url)
+                    ' When no parent upload is found, the link to the original falls back to the
+                    ' thumbnail's own url.
+                    If Not IsNothing(ori) Then hsup.Add("originalurl", ori.Url) Else hsup.Add("originalurl", img.Url)
+                    hsup.Add("originalname", Functions.Current.XmlEncode(img.OriginalName))
+                    hsup.Add("title", Functions.Current.XmlEncode(img.Title))
+                    hsup.Add("size", img.SizeText)
+                    hsup.Add("intro", Functions.Current.XmlEncode(img.Intro))
+                    hsup.Add("name", Functions.Current.XmlEncode(img.Name))
+                    hsup.Add("author", Functions.Current.XmlEncode(Container.Users(img.UserGUID).Name))
+                    hsup.Add("editurl", Blog("adminurl") & "upload_edit.aspx?id=" & img.ID.ToString)
+                    hsup.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" & img.ID.ToString)
+                    hsup.Add("date", Functions.Current.XmlEncode(img.CreateTime.ToString("d")))
+                    uphs.Add(hsup)
+                    odd = Not odd
+                Next
+
+                atpl.SetAttribute("post", gallery)
+                atpl.SetAttribute("uploads", uphs)
+                atpl.SetAttribute("pagebar", gallery.UploadList.PageBar)
+                atpl.SetAttribute("blog", Blog)
+
+                ' The rendered template carries one "{~#hr#~}" marker per thumbnail. Each loop
+                ' pass replaces only the first remaining marker.
+                Dim atplstr As String = atpl.ToString
+                Dim count As Integer = 0
+                Dim rowcount As Integer = Container.Config("SITE_THUMBNAIL_COUNT_IN_ROW").Value
+                ' Clamped to at least 1 so the Mod below never divides by zero.
+                If rowcount < 1 Then rowcount = 1
+                While InStr(atplstr, "{~#hr#~}") > 0
+                    count += 1
+                    ' Every rowcount-th marker becomes a hidden clearing rule and the rest are
+                    ' removed. For example, with rowcount 4 and 10 markers, rules replace the 4th
+                    ' and 8th.
+                    If count Mod rowcount <> 0 Then
+                        atplstr = Replace(atplstr, "{~#hr#~}", "", 1, 1)
+                    Else
+                        atplstr = Replace(atplstr, "{~#hr#~}", "<hr style=""margin-top:1px;margin-bottom:1px;clear:both;visibility:hidden;"" />", 1, 1)
+                    End If
+                End While
+
+                gallery.Name = gallery.Name
+                gallery.Content = atplstr
+                If Container.Config("SITE_COMMENT_CLOSE").Value Then gallery.IsClose = True
+                stg.SetAttribute("post", gallery)
+                stg.SetAttribute("commentspagebar", gallery.CommentsPageBar)
+
+                Blog("title") = gallery.Name & " &laquo; " & Blog("name")
+            Else
+                ' Response.End stops the request here, so the rendering below runs only for a
+                ' found gallery.
+                context.Response.StatusCode = 404
+                context.Response.End()
+            End If
+
+            Blog("footer") = Blog("footer") & "<!-- " & Container.QueryCount.ToString & " queries. " & Container.StopWatch.RunTime & " millisecond. -->"
+            stg.SetAttribute("blog", Blog)
+
+            For Each entry As String In Widgets.Keys
+                stg.SetAttribute(entry, Widgets(entry))
+            Next
+
+            For Each entry As String In Modules.Keys
+                stg.SetAttribute(entry, Modules(entry))
+            Next
+
+            context.Response.Write(stg.ToString)
+
+            System_Terminate()
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,20 @@
+Imports System.Collections.Generic
+Imports System.Web
+
+Public MustInherit Class CatalogList
+    Inherits BaseList(Of Catalog)
+
+    Public Container As Container
+
+    Public MustOverride Overrides Function Del(ByVal ID As Integer) As Boolean
+    Public MustOverride Overrides Function Del(ByVal GUID As Guid) As Boolean
+    Public MustOverride Overrides Function Insert(ByVal Entry As Catalog) As Boolean
+    Public MustOverride Overrides Function InsertorUpdate(ByVal Entry As Catalog) As Boolean
+    Public MustOverride Overrides Function List(ByVal Params As Dictionary(Of String, Object)) As Boolean
+    Public MustOverride Overrides Function Load(ByVal ID As Integer) As Catalog
+    Public MustOverride Overrides Function Load(ByVal ID As Integer, ByRef Entry As Catalog) As Boolean
+    Public MustOverride Overrides Function Load(ByVal GUID As Guid) As Catalog
+    Public MustOverride Overrides Function Load(ByVal GUID As Guid, ByRef Entry As Catalog) As Boolean
+    Public MustOverride Overrides Function Update(ByVal ID As Integer, ByVal Entry As Catalog) As Boolean
+    Public MustOverride Overrides Function Update(ByVal GUID As Guid, ByVal Entry As Catalog) As Boolean
+End Class

@@ -1,0 +1,165 @@
+Imports System.Collections.Generic
+Imports Dalvitix.Common
+Imports Dalvitix.Common.ExtensionMethods
+
+Public MustInherit Class Gallery
+    Inherits Post
+
+#Region "Construct"
+    Public Sub New(ByVal Container As Container)
+        MyBase.New(Container)
+        Me.Container = Container
+
+    End Sub
+
+
+#End Region
+
+#Region "Properties"
+    Public UploadList As UploadList = Nothing
+
+    ''' <summary>
+    ''' Return link of the default covers. <remarks>If the gallery no exists covers, will be return this value.</remarks>
+    ''' </summary>
+    Public Overridable ReadOnly Property DefaultImage As String
+        Get
+            Return String.Empty
+        End Get
+    End Property
+
+    Public Container As Container
+
+    Public Overrides Property Name As String
+        Get
+            Return MyBase.Name
+        End Get
+        Set(ByVal value As String)
+            If String.IsNullOrEmpty(value) = True Then
+                value = CreateTime.ToString("g")
+            End If
+            MyBase.Name = value
+        End Set
+    End Property
+    Public Overridable ReadOnly Property Excerpt As String
+        Get
+            Return String.Copy(Content)
+        End Get
+    End Property
+
+    Public Overridable ReadOnly Property IsNoneComment As Boolean
+        Get
+            If CommentCount = 0 Then Return True
+        End Get
+    End Property
+    Public Overridable ReadOnly Property IsOneComment As Boolean
+        Get
+            If CommentCount = 1 Then Return True
+        End Get
+    End Property
+
+    Public ReadOnly Overloads Property Type As PostType
+        Get
+            Return PostType.Gallery
+        End Get
+    End Property
+
+    Public Overridable ReadOnly Property HrefName As String
+        Get
+            Return String.Copy("<a href=""" + Url + """>" + Name + "</a>")
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Url As String
+        Get
+            Dim I As Item
+            Dim ICs = Container.ActionSplitConfig.Clone
+            I = ICs.Item("{%SiteName%}")
+            I.Value = Container.Site.Name
+            I = ICs.Item("{%Year%}")
+            I.Value = CreateTime.ToString("yyyy")
+            I = ICs.Item("{%Month%}")
+            I.Value = CreateTime.ToString("MM")
+            I = ICs.Item("{%Day%}")
+            I.Value = CreateTime.ToString("dd")
+            I = ICs.Item("{%PostID%}")
+            I.Value = ID.ToString
+            I = ICs.Item("{%PostGUID%}")
+            I.Value = GUID.ToString
+            I = ICs.Item("{%HostDirectory%}")
+            I.Value = Container.Site.Host
+
+            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("gallery_single").Value, ICs)
+
+        End Get
+    End Property
+
+
+    Public Overridable Sub GetUploads(Optional ByVal Page As Integer = 1, Optional ByVal PageSize As Integer = 0, Optional ByVal UrlRegex As String = Nothing)
+        If PageSize = 0 Then
+            PageSize = Me.Container.Config("SITE_BLOG_LIST_COUNT").Value
+        End If
+
+        If String.IsNullOrEmpty(UrlRegex) = True Then
+            UrlRegex = Container.ActionConfig("post_single_thumbspage").Value
+        End If
+
+        Dim ICs = Container.ActionSplitConfig.Clone
+        ICs("{%SiteName%}").Value = Container.Site.Name
+        ICs("{%Year%}").Value = CreateTime.ToString("yyyy")
+        ICs("{%Month%}").Value = CreateTime.ToString("MM")
+        ICs("{%Day%}").Value = CreateTime.ToString("dd")
+        ICs("{%PostID%}").Value = ID.ToString
+        ICs("{%PostGUID%}").Value = GUID.ToString
+        ICs("{%PostUrl%}").Value = Url
+        ICs("{%HostDirectory%}").Value = Container.Site.Host
+
+        UploadList = Container.GetUploadList
+        Dim Params As New Dictionary(Of String, Object)
+        Params.Add("Page", Page)
+        Params.Add("PageSize", PageSize)
+        Params.Add("UrlRegex", UrlRegex)
+        Params.Add("PostGUID", GUID)
+        Params.Add("PathRegexConfig", ICs)
+
+        If Page = -1 Then
+            Params.Remove("Page")
+            Params.Remove("PageSize")
+        End If
+        UploadList.List(Params)
+    End Sub
+
+
+    Public Overridable ReadOnly Property CoverUrl As String
+        Get
+            If CoverID <> 0 Then
+                Dim CU = Container.GetUploadList.Load(CoverID)
+                If IsNothing(CU) = False Then
+                    Return CU.Url
+                End If
+            End If
+
+            If IsNothing(UploadList) = False Then
+                If UploadList.Items.Count > 0 Then
+                    Return UploadList.Items(0).Url
+                End If
+            End If
+            Return String.Empty
+        End Get
+    End Property
+
+
+    Public Overridable Property CoverID As Integer
+        Get
+            If IsNumeric(Content) = True Then
+                Return CInt(Content)
+            End If
+            Return Nothing
+        End Get
+        Set(ByVal value As Integer)
+            Content = value.ToString
+        End Set
+    End Property
+
+#End Region
+
+End Class

@@ -1,0 +1,17 @@
+Public MustInherit Class UserList
+	Inherits BaseList(Of User)
+
+	Public Container As Container
+
+	Public MustOverride Overrides Function Del(ByVal ID As Integer) As Boolean
+	Public MustOverride Overrides Function Del(ByVal GUID As Guid) As Boolean
+	Public MustOverride Overrides Function Insert(ByVal Entry As User) As Boolean
+	Public MustOverride Overrides Function InsertorUpdate(ByVal Entry As User) As Boolean
+	Public MustOverride Overrides Function List(ByVal Params As Dictionary(Of String, Object)) As Boolean
+	Public MustOverride Overrides Function Load(ByVal ID As Integer) As User
+	Public MustOverride Overrides Function Load(ByVal ID As Integer, ByRef Entry As User) As Boolean
+	Public MustOverride Overrides Function Load(ByVal GUID As Guid) As User
+	Public MustOverride Overrides Function Load(ByVal GUID As Guid, ByRef Entry As User) As Boolean
+	Public MustOverride Overrides Function Update(ByVal ID As Integer, ByVal Entry As User) As Boolean
+	Public MustOverride Overrides Function Update(ByVal GUID As Guid, ByVal Entry As User) As Boolean
+End Class

@@ -1,0 +1,30 @@
+''' <summary>
+''' 验证类型
+''' </summary>
+Public Enum VerifyType
+
+    ''' <summary>
+    ''' 不加密
+    ''' </summary>
+    Original
+
+    ''' <summary>
+    ''' MD5加密
+    ''' </summary>
+    MD5
+
+    ''' <summary>
+    ''' SHA1加密
+    ''' </summary>
+    SHA1
+
+    ''' <summary>
+    ''' SHA256加密
+    ''' </summary>
+    SHA256
+
+    ''' <summary>
+    ''' SHA512加密
+    ''' </summary>
+    SHA512
+End Enum

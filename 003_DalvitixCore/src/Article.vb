@@ -1,10 +1,11 @@
 Imports Dalvitix.Common
+Imports Dalvitix.Common.ExtensionMethods.StringExtensionMethods
 
 ''' <summary>
 ''' Base for blog articles. Tags are held only as GUIDs and resolved through Container when
 ''' names or links are needed.
 ''' </summary>
-Public MustInherit Class Article
+Partial Public MustInherit Class Article
     Inherits Post
 
 #Region "属性"

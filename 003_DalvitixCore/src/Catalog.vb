@@ -2,7 +2,7 @@ Imports Dalvitix.Common
 Imports Dalvitix.Common.ExtensionMethods
 
 Partial Public MustInherit Class Catalog
-    Inherits BaseTerm
+    Inherits BaseCategory
 
 #Region "Construct"
     Public Sub New(ByVal Container As Container)
@@ -15,9 +15,25 @@ Partial Public MustInherit Class Catalog
 
     Public Overridable Property Container As Container
 
-    Public Overridable Overloads ReadOnly Property Type As TypeConst
+    Public Overrides ReadOnly Property Type As CategoryType
         Get
-            Return TypeConst.Category
+            Return CategoryType.Catalog
+        End Get
+    End Property
+
+    Public Overridable ReadOnly Property HrefName() As String
+        Get
+            Return String.Copy("<a href=""" & Me.Url & """>" & Me.Name & "</a>")
+        End Get
+    End Property
+
+    Public Overrides ReadOnly Property Url() As String
+        Get
+            Dim c As ItemConfig(Of Item) = Me.Container.ActionSplitConfig.Clone()
+            c("{%SiteName%}").Value = Me.Container.Site.Name
+            c("{%CategoryID%}").Value = Me.ID.ToString
+            c("{%HostDirectory%}").Value = Me.Container.Site.Host
+            Return Functions.Current.GetUrlbyRegex(Me.Container.ActionConfig("blog_catalog_list").Value, c)
         End Get
     End Property
 

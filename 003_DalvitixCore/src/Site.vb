@@ -96,7 +96,7 @@ Public MustInherit Class Site : Inherits BaseSite
             ' The empty string is ignored so the current settings survive; any other value
             ' replaces the whole config rather than merging into it.
             If String.Compare(value, String.Empty) <> 0 Then
-                FConfig = (New ItemConfig(Of Item).LoadString(value))
+                FConfig = (New ItemConfig(Of Item)().LoadString(value))
             End If
         End Set
     End Property

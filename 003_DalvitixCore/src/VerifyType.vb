@@ -27,4 +27,14 @@ Public Enum VerifyType
     ''' SHA512加密
     ''' </summary>
     SHA512
+
+    ''' <summary>
+    ''' Plain password, as the login form posts it.
+    ''' </summary>
+    Password = Original
+
+    ''' <summary>
+    ''' SHA256 of the password, as the login cookie holds it.
+    ''' </summary>
+    UserNamePasswordGUID = SHA256
 End Enum

@@ -15,7 +15,6 @@ Public MustInherit Class BaseCategory
     Public Overridable Property ModifiTime As Date
     Public Overridable Property SiteGUID As Guid
     Public Overridable Property UserGUID As Guid
-    Public Overridable Property [Order] As Integer
 
     ''' <summary>
     ''' Strings start empty; the backing fields are set directly, so no override runs here.

@@ -1,5 +1,3 @@
-Imports Dalvitix.Common
-
 ''' <summary>
 ''' Base for articles, pages and galleries: the stored columns of a post.
 ''' </summary>
@@ -8,9 +6,6 @@ Public MustInherit Class BasePost
 
     Public Overridable Property ID As Integer
     Public Overridable Property GUID As Guid
-    Public Overridable Property IsDisable As Boolean
-    Public Overridable Property IsUnaudited As Boolean
-    Public Overridable Property IsDelete As Boolean
     Public Overridable Property Name As String
     Public Overridable Property SlugName As String
     Public Overridable Property Intro As String
@@ -18,10 +13,8 @@ Public MustInherit Class BasePost
     Public Overridable Property Note As String
     Public Overridable Property CreateTime As Date
     Public Overridable Property ModifiTime As Date
-    Public Overridable Property ParentGUID As Guid
     Public Overridable Property SiteGUID As Guid
     Public Overridable Property UserGUID As Guid
-    Public Overridable Property [Order] As Integer
     Public Overridable Property CatalogGUID As Guid
     Public Overridable Property Tag As String
     Public Overridable Property Status As PostStatus
@@ -41,20 +34,4 @@ Public MustInherit Class BasePost
         _Note = String.Empty
         _Tag = String.Empty
     End Sub
-
-    Private FMeta As String = String.Empty
-
-    ''' <summary>
-    ''' MetaItem serialized; an empty value leaves MetaItem as it was.
-    ''' </summary>
-    Public Overridable Property Meta() As String
-        Get
-            FMeta = If(MetaItem.Count = 0, String.Empty, MetaItem.Serialize)
-            Return FMeta
-        End Get
-        Set(ByVal value As String)
-            FMeta = value
-            If Not String.IsNullOrEmpty(FMeta) Then MetaItem = New ItemConfig(Of Common.Item)().LoadString(FMeta)
-        End Set
-    End Property
 End Class

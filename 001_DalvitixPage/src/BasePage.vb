@@ -11,6 +11,7 @@ Imports Antlr.StringTemplate
 Public MustInherit Class BasePage
 
     Inherits System.Web.UI.Page
+    Implements System.Web.SessionState.IRequiresSessionState
 
     Public Container As Container
 

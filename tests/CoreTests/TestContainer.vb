@@ -7,6 +7,7 @@ Public Class TestContainer
 
     Public ReadOnly TestSite As New TestSite(Me)
     Public ReadOnly UserStore As New List(Of User)
+    Public ReadOnly TestTheme As New Theme(Me)
 
     Public Sub New()
         TestSite.Name = "Blog"
@@ -35,7 +36,7 @@ Public Class TestContainer
     End Property
     Public Overrides ReadOnly Property Theme As Theme
         Get
-            Throw New NotSupportedException
+            Return TestTheme
         End Get
     End Property
     Public Overrides Sub Initialize()

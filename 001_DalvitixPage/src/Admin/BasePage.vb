@@ -1172,7 +1172,7 @@ Namespace Admin
             Return Me.BuildModules(Container.Modules)
         End Function
 
-        Public Overridable Function BuildModules(ByVal ModuleGuids() As Guid) As List(Of Dalvitix.Core.Module)
+        Public Overridable Function BuildModules(ByVal ParamArray ModuleGuids() As Guid) As List(Of Dalvitix.Core.Module)
             Dim ModuleList As New List(Of Dalvitix.Core.Module)
             For Each ModuleGuid As Guid In ModuleGuids
                 ModuleList.Add(Container.GetModuleList.Load(ModuleGuid))

@@ -26,12 +26,12 @@ Public Class Page_Del
 
 		Dim pls = New List(Of Post)
 
-		For Each id In ids
+		For Each id As Integer In ids
 			pls.Add(Me.Container.GetPostList.Load(id)) '此处要分为二步主要考虑到评论要删除，并且省去一些功能性代码
 		Next
 
 		Dim deletedcomments = DelComments(pls) '删除相关评论
-		For Each id In ids
+		For Each id As Integer In ids
 			Me.Container.GetPageList.Del(id) '删除页面
 		Next
 

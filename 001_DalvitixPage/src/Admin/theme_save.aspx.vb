@@ -24,7 +24,7 @@ Public Class Theme_Save
         If Not IsNothing(context.Request.Form.GetValues("sourceurl")) Then _theme.SourceUrl = Trim$(context.Request.Form("sourceurl"))
         If Not IsNothing(context.Request.Form.GetValues("version")) Then _theme.Version = Trim$(context.Request.Form("version"))
         If Not IsNothing(context.Request.Form.GetValues("createtime")) Then _theme.CreateTime = DateTime.Parse(Trim$(context.Request.Form("createtime")))
-        _theme.Name = Functions.HtmlRemove(_theme.Name)
+        _theme.Name = Functions.Current.HtmlRemove(_theme.Name)
         _theme.ModifiTime = DateTime.Now
 
         _theme.SaveInfo()

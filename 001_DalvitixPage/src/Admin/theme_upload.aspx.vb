@@ -18,7 +18,7 @@ Public Class Theme_Upload
             context.Session.Remove("dti")
 
         Else
-            If _theme.Load(context.Request.Files.Item("dti").InputStream) Then
+            If _theme.Load(context.Request.Files.Item("dti").InputStream, False) Then
                 If _themeTmp.Load(My.Computer.FileSystem.GetDirectoryInfo(Container.MapPath("~\themes\") & _theme.SlugName)) = True Then
                     If IsNothing(context.Request.QueryString.GetValues("confirm")) = True Then
                         Dim tmp As IO.Stream = context.Request.Files.Item("dti").InputStream

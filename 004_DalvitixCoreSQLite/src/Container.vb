@@ -41,8 +41,9 @@ Public Class Container
     ''' </summary>
     Public Overrides Sub Initialize()
         Dim resource As New ResourceManager("Dalvitix.Core.Resource", Reflection.Assembly.Load("Dalvitix.Core"))
-        GlobalConfig = New ItemConfig(Of Item)().LoadString(resource.GetString("global_config"))
-        SiteConfig = New ItemConfig(Of Item)().LoadString(resource.GetString("site_config"))
+        Dim settings = Function(name As String) New ItemConfig(Of Item)().LoadString(resource.GetString(name))
+        GlobalConfig = settings("global_config")
+        SiteConfig = settings("site_config")
         Config = GlobalConfig.Clone
         For Each i As Item In SiteConfig.Values
             Config.Add(New Item(i.Name, i.Value))
@@ -64,14 +65,14 @@ Public Class Container
         Next
 
         Dim rewrite = CBool(Config("SITE_REWRITE_ENABLE").Value)
-        ActionConfig = New ItemConfig(Of Item)().LoadString(resource.GetString(If(rewrite, "action_config", "action2_config")))
-        RewriteConfig = New ItemConfig(Of Item)().LoadString(resource.GetString(If(rewrite, "rewrite_config", "rewrite2_config")))
-        ActionSplitConfig = New ItemConfig(Of Item)().LoadString(resource.GetString("actionsplit_config"))
+        ActionConfig = settings(If(rewrite, "action_config", "action2_config"))
+        RewriteConfig = settings(If(rewrite, "rewrite_config", "rewrite2_config"))
+        ActionSplitConfig = settings("actionsplit_config")
         ActionSplitConfig("{%HostDirectory%}").Value = FSite.Host
         ActionSplitConfig("{%SiteName%}").Value = FSite.Name
-        SmiliesConfig = New ItemConfig(Of Item)().LoadString(resource.GetString("smilies_config"))
-        QuestionConfig = New ItemConfig(Of Item)().LoadString(resource.GetString("qa_config"))
-        LanguageConfig = New ItemConfig(Of Item)().LoadString(resource.GetString("language_config"))
+        SmiliesConfig = settings("smilies_config")
+        QuestionConfig = settings("qa_config")
+        LanguageConfig = settings("language_config")
 
         FTheme = New Core.Theme(Me)
         FTheme.Load(New IO.DirectoryInfo(MapPath("~/themes/" & Config("SITE_THEME").Value)))

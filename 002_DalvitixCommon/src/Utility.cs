@@ -42,6 +42,7 @@ namespace Dalvitix.Common
 		}
 		public virtual string MapPath(string virtualPath)
 		{
+			virtualPath = virtualPath.Replace('\\', '/');
 			if (HttpContext.Current != null)
 				return HttpContext.Current.Server.MapPath(virtualPath);
 			return HostingEnvironment.MapPath(virtualPath);

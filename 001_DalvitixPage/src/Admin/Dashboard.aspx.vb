@@ -70,7 +70,7 @@ Public Class Dashboard
         Blog("fullproduct") += "Dalvitix.Core.SQLite.dll".PadRight(30, " ") & " - " & System.Diagnostics.FileVersionInfo.GetVersionInfo(Utility.Current.MapPath("~/bin/Dalvitix.Core.SQLite.dll")).FileVersion & "<br/>"
         Blog("fullproduct") += "Dalvitix.Page.dll".PadRight(30, " ") & " - " & System.Diagnostics.FileVersionInfo.GetVersionInfo(Utility.Current.MapPath("~/bin/Dalvitix.Page.dll")).FileVersion & "<br/>"
         Blog("fullproduct") += "Dalvitix.Portal.dll".PadRight(30, " ") & " - " & System.Diagnostics.FileVersionInfo.GetVersionInfo(Utility.Current.MapPath("~/bin/Dalvitix.Portal.dll")).FileVersion & "<br/>"
-        Blog("fullproduct") += "antlr.runtime.dll".PadRight(30, " ") & " - " & System.Diagnostics.FileVersionInfo.GetVersionInfo(Utility.Current.MapPath("~/bin/antlr.runtime.dll")).FileVersion & "<br/>"
+        Blog("fullproduct") += "Antlr4.StringTemplate.dll".PadRight(30, " ") & " - " & System.Diagnostics.FileVersionInfo.GetVersionInfo(Utility.Current.MapPath("~/bin/Antlr4.StringTemplate.dll")).FileVersion & "<br/>"
         Blog("fullproduct") += "StringTemplate.dll".PadRight(30, " ") & " - " & System.Diagnostics.FileVersionInfo.GetVersionInfo(Utility.Current.MapPath("~/bin/StringTemplate.dll")).FileVersion & "<br/>"
         Blog("fullproduct") += "System.Data.SQLite.dll".PadRight(30, " ") & " - " & System.Diagnostics.FileVersionInfo.GetVersionInfo(Utility.Current.MapPath("~/bin/System.Data.SQLite.dll")).FileVersion & "<br/>"
         Blog("fullproduct") += "</pre>"

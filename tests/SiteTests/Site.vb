@@ -1,0 +1,60 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Net
+
+''' <summary>
+''' The site started as the README starts it (bash start.sh WEBROOT PORT) over a fresh web root,
+''' and installed over HTTP through install.aspx; stopped when the tests are done.
+''' </summary>
+Public Class Site
+    Implements IDisposable
+
+    Public Const SiteName As String = "Test Blog", Account As String = "admin", Password As String = "secret12"
+    Public ReadOnly Url As String
+    Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "dalvitix-" & Guid.NewGuid.ToString("N"))
+    ''' <summary>What install.aspx answered to the install form.</summary>
+    Public ReadOnly Installed As Browser.Answer
+    Private ReadOnly Server As Process
+
+    Public Sub New()
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Url = "http://127.0.0.1:" & port & "/"
+
+        Dim repository As String = AppDomain.CurrentDomain.BaseDirectory
+        Do Until File.Exists(Path.Combine(repository, "start.sh"))
+            repository = Path.GetDirectoryName(repository.TrimEnd("/"c))
+        Loop
+        Server = Process.Start(New ProcessStartInfo("bash", "-c ""exec bash start.sh '" & Root & "' " & port & " > '" & Root & ".log' 2>&1""") With {.WorkingDirectory = repository, .UseShellExecute = False})
+
+        Dim visitor As New Browser(Me)
+        Dim deadline As Date = Now.AddMinutes(5)
+        Do Until visitor.Get("install.aspx").Status = 200
+            If Server.HasExited OrElse Now > deadline Then Throw New Exception("The site did not start: " & File.ReadAllText(Root & ".log"))
+            Threading.Thread.Sleep(1000)
+        Loop
+        Installed = visitor.Post("install.aspx", "sitename=" & SiteName & "&username=" & Account & "&userpassword=" & Password)
+    End Sub
+
+    ''' <summary>A browser logged in as the site's administrator.</summary>
+    Public Function Administrator() As Browser
+        Dim admin As New Browser(Me)
+        admin.Post("login.aspx", "username=" & Account & "&password=" & Password)
+        Return admin
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Process.Start("kill", "-TERM " & Server.Id).WaitForExit()
+        Server.WaitForExit(10000)
+        Directory.Delete(Root, True)
+        Directory.Delete(Root & ".nginx", True)
+        File.Delete(Root & ".log")
+    End Sub
+End Class
+
+<CollectionDefinition("Site")>
+Public Class SiteCollection
+    Implements ICollectionFixture(Of Site)
+End Class

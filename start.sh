@@ -9,17 +9,14 @@ port="${2:-8080}"
 fcgi=$((port + 1))
 state="$root.nginx"
 
-for project in 001_DalvitixPage/src/DalvitixPage.vbproj 004_DalvitixCoreSQLite/src/DalvitixCoreSQLite.vbproj 005_DalvitixPortal/src/DalvitixPortal.vbproj; do
-  dotnet build "$project" -nologo -v q -clp:ErrorsOnly
-done
-npm install --no-audit --no-fund --silent
-
 # The site's own files; what the site has changed since an earlier start stays.
 mkdir -p "$root/bin" "$root/App_Data" "$root/upload" "$root/common/javascript" "$root/common/style" "$state"
 cp -rn web/. "$root/"
 for part in 001_DalvitixPage 004_DalvitixCoreSQLite 005_DalvitixPortal; do
+  dotnet build "$part"/src/*.vbproj -nologo -v q -clp:ErrorsOnly
   cp "$part"/src/bin/Debug/net48/*.dll "$root/bin/"
 done
+npm install --no-audit --no-fund --silent
 cp node_modules/jquery/dist/jquery.js stubs/thickbox/thickbox.js "$root/common/javascript/"
 cp stubs/thickbox/thickbox.css "$root/common/style/"
 

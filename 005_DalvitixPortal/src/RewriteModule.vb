@@ -10,6 +10,10 @@ Imports System.Text.RegularExpressions
 Public Class RewriteModule
     Implements IHttpModule
 
+    ' The rules as last read, and the file's write time then; each application instance keeps its own.
+    Private Rules As ItemConfig(Of Item)
+    Private RulesTime As Date
+
     Public Sub Init(ByVal application As HttpApplication) Implements IHttpModule.Init
         AddHandler application.BeginRequest, AddressOf BeginRequest
     End Sub
@@ -18,9 +22,13 @@ Public Class RewriteModule
         Dim context As HttpContext = CType(sender, HttpApplication).Context
         Dim fileName As String = Utility.Current.MapPath(ConfigurationManager.AppSettings("Dalvitix_RewriteConfig_FileName"))
         If Not IO.File.Exists(fileName) Then Return
+        If IO.File.GetLastWriteTimeUtc(fileName) <> RulesTime Then
+            RulesTime = IO.File.GetLastWriteTimeUtc(fileName)
+            Rules = New ItemConfig(Of Item)().LoadFile(fileName)
+        End If
 
         Dim path As String = context.Request.AppRelativeCurrentExecutionFilePath.Substring(2)
-        For Each rule As Item In New ItemConfig(Of Item)().LoadFile(fileName)
+        For Each rule As Item In Rules
             Dim pattern As New Regex("^" & rule.Name & "$", RegexOptions.IgnoreCase)
             If pattern.IsMatch(path) Then
                 Dim target As String = pattern.Replace(path, rule.Value)

@@ -12,8 +12,8 @@ Public Class Site
     Public Const SiteName As String = "Test Blog", Account As String = "admin", Password As String = "secret12"
     Public ReadOnly Url As String
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "dalvitix-" & Guid.NewGuid.ToString("N"))
-    ''' <summary>What install.aspx answered to the install form.</summary>
-    Public ReadOnly Installed As Browser.Answer
+    ''' <summary>What install.aspx answered to a form with a 3-character account, then to the good form.</summary>
+    Public ReadOnly Refused, Installed As Browser.Answer
     Private ReadOnly Server As Process
 
     Public Sub New()
@@ -35,6 +35,7 @@ Public Class Site
             If Server.HasExited OrElse Now > deadline Then Throw New Exception("The site did not start: " & File.ReadAllText(Root & ".log"))
             Threading.Thread.Sleep(1000)
         Loop
+        Refused = visitor.Post("install.aspx", "sitename=" & SiteName & "&username=adm&userpassword=" & Password)
         Installed = visitor.Post("install.aspx", "sitename=" & SiteName & "&username=" & Account & "&userpassword=" & Password)
     End Sub
 

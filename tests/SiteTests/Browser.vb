@@ -3,7 +3,7 @@ Imports System.Net
 Imports System.Text
 
 ''' <summary>
-''' Requests pages of the site with its own cookies, sending the page it was last on as the
+''' Requests pages of the site with its own cookies, sending a browser's name, and the page it was last on as the
 ''' referrer, as a browser does; redirects are answered, not followed.
 ''' </summary>
 Public Class Browser
@@ -39,6 +39,7 @@ Public Class Browser
         Dim request As HttpWebRequest = CType(WebRequest.Create(Site.Url & path), HttpWebRequest)
         request.CookieContainer = Cookies
         request.AllowAutoRedirect = False
+        request.UserAgent = "SiteTests"
         If Referrer IsNot Nothing Then request.Referer = Referrer
         If form IsNot Nothing Then
             request.Method = "POST"

@@ -9,11 +9,6 @@ Public Class InstallTests
         Me.Site = site
     End Sub
 
-    ''' <summary>Publishes an article through the editor's form target.</summary>
-    Private Shared Sub Publish(ByVal admin As Browser, ByVal title As String)
-        admin.Post("admin/article_save.aspx", "id=0&title=" & title & "&content=Notes on " & title & "&status=1&tags=&catalog=Tea&date=&time=")
-    End Sub
-
     <Fact>
     Public Sub InstallRefusesAShortAccountThenCreatesTheSiteOnce()
         Assert.Contains("用户帐号必须在4-20长度", Site.Refused.Body)
@@ -46,7 +41,7 @@ Public Class InstallTests
     <Fact>
     Public Sub AdminEntryRunsTheDashboard()
         Dim admin = Site.Administrator()
-        Publish(admin, "Dashboard Brew")
+        Site.Publish(admin, "Dashboard Brew", "catalog=Tea&tags=")
 
         ' The first visit of a session is welcomed; the first visit after install also builds the modules.
         Dim dashboard = admin.Get("admin/")
@@ -71,8 +66,8 @@ Public Class InstallTests
     <Fact>
     Public Sub AdminSearchReachesTheMatchingList()
         Dim admin = Site.Administrator()
-        Publish(admin, "Oolong Evening")
-        Publish(admin, "Puer Morning")
+        Site.Publish(admin, "Oolong Evening", "catalog=Tea&tags=")
+        Site.Publish(admin, "Puer Morning", "catalog=Tea&tags=")
 
         Dim search = admin.Post("admin/search.aspx", "t=1&s=Oolong")
         Assert.Equal("/admin/article_list.aspx?s=Oolong", search.Location)

@@ -1,6 +1,7 @@
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
+Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' The site started as the README starts it (bash start.sh WEBROOT PORT) over a fresh web root,
@@ -45,6 +46,24 @@ Public Class Site
         admin.Post("login.aspx", "username=" & Account & "&password=" & Password)
         Return admin
     End Function
+
+    ''' <summary>Publishes an article through the editor's form target; the fields give at least its catalog and tags.</summary>
+    Public Shared Sub Publish(ByVal admin As Browser, ByVal title As String, ByVal fields As String)
+        admin.Post("admin/article_save.aspx", "id=0&title=" & title & "&content=Notes on " & title & "&status=1&date=&time=&" & fields)
+    End Sub
+
+    ''' <summary>Posts a guest's comment through the comment form of the page at the path.</summary>
+    Public Shared Sub Comment(ByVal visitor As Browser, ByVal path As String, ByVal author As String, ByVal text As String)
+        Dim post As String = Regex.Match(visitor.Get(path).Body, "name=""postguid"" value=""([^""]+)""").Groups(1).Value
+        visitor.Post("cmd/sendcomment.aspx", "postguid=" & post & "&author=" & author & "&email=" & author & "@example.org&url=&comment=" & text)
+    End Sub
+
+    ''' <summary>Turns URL rewriting on or off from the settings form, whose next visit writes the rewrite file.</summary>
+    Public Shared Sub Rewriting(ByVal admin As Browser, ByVal enable As Boolean)
+        admin.Get("admin/site_setting.aspx")
+        admin.Post("admin/site_save.aspx", "site_rewrite_enable=" & If(enable, "1", "0"))
+        admin.Get("admin/site_setting.aspx")
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Process.Start("kill", "-TERM " & Server.Id).WaitForExit()

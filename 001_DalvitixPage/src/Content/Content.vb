@@ -151,7 +151,8 @@ Public Class Article_List
             QueryConditions.Add("UrlRegex", Container.ActionConfig("blog_list").Value)
 
             Select Case context.Request.QueryString("page")
-                Case Container.ActionSplitConfig("{%Default%}").Value, "1"
+                ' The site root itself comes without a page, and is the first page too.
+                Case Container.ActionSplitConfig("{%Default%}").Value, "1", Nothing
                     '第一页
                     Blog("title") = Blog.Item("name")
                     ' RSD, wlwmanifest and RSS discovery links appear only on the first page of

@@ -56,7 +56,7 @@ Public Class Browser
         Catch ex As WebException
             Return New Answer
         End Try
-        Referrer = request.RequestUri.ToString
+        Referrer = request.RequestUri.AbsoluteUri
         Using response
             Using reader As New StreamReader(response.GetResponseStream(), Encoding.UTF8)
                 Return New Answer With {.Status = CInt(response.StatusCode), .Location = response.Headers("Location"), .Body = reader.ReadToEnd()}

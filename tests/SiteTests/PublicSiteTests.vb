@@ -5,14 +5,10 @@ Imports System.Xml
 ''' <summary>The public site and its feeds, on content made through the admin.</summary>
 <Collection("Site")>
 Public Class PublicSiteTests
-    Private ReadOnly Site As Site
-    Private ReadOnly Admin As Browser
-    Private ReadOnly Visitor As Browser
+    Inherits SiteVisit
 
     Public Sub New(ByVal site As Site)
-        Me.Site = site
-        Admin = site.Administrator()
-        Visitor = New Browser(site)
+        MyBase.New(site)
     End Sub
 
     ''' <summary>Where the page links the text to, relative to the site.</summary>
@@ -114,11 +110,11 @@ Public Class PublicSiteTests
         Assert.Contains("<div class=""content"">Our tea room</div>", page.Body)
         Assert.Equal(404, Visitor.Get("tearoom.aspx").Status)
 
-        Site.Rewriting(Admin, True)
+        Site.Settings(Admin, "site_setting.aspx", "site_rewrite_enable=1")
         Try
             Assert.Contains("<div class=""content"">Our tea room</div>", Visitor.Get("tearoom.aspx").Body)
         Finally
-            Site.Rewriting(Admin, False)
+            Site.Settings(Admin, "site_setting.aspx", "site_rewrite_enable=0")
         End Try
     End Sub
 
@@ -181,7 +177,7 @@ Public Class PublicSiteTests
     Public Sub EveryPrintedUrlReachesItsPageWithRewritingOffAndOn()
         Site.Publish(Admin, "Linked Everywhere", "catalog=Linked Shelf&tags=linked")
         For Each rewriting In {False, True}
-            Site.Rewriting(Admin, rewriting)
+            Site.Settings(Admin, "site_setting.aspx", "site_rewrite_enable=" & If(rewriting, "1", "0"))
             Try
                 Dim home = Visitor.Get("")
                 Dim pages As New List(Of String) From {home.Body, Visitor.Get(Link(home.Body, "Linked Everywhere")).Body}
@@ -195,7 +191,7 @@ Public Class PublicSiteTests
                     Next
                 Next
             Finally
-                Site.Rewriting(Admin, False)
+                Site.Settings(Admin, "site_setting.aspx", "site_rewrite_enable=0")
             End Try
         Next
     End Sub

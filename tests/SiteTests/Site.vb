@@ -12,23 +12,21 @@ Public Class Site
 
     Public Const SiteName As String = "Test Blog", Account As String = "admin", Password As String = "secret12"
     Public ReadOnly Url As String
+    ''' <summary>The checkout the site is built from, found by its start.sh.</summary>
+    Public ReadOnly Repository As String = AppDomain.CurrentDomain.BaseDirectory
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "dalvitix-" & Guid.NewGuid.ToString("N"))
     ''' <summary>What install.aspx answered to a form with a 3-character account, then to the good form.</summary>
     Public ReadOnly Refused, Installed As Browser.Answer
     Private ReadOnly Server As Process
 
     Public Sub New()
-        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
+        Dim port As Integer = FreePort()
         Url = "http://127.0.0.1:" & port & "/"
 
-        Dim repository As String = AppDomain.CurrentDomain.BaseDirectory
-        Do Until File.Exists(Path.Combine(repository, "start.sh"))
-            repository = Path.GetDirectoryName(repository.TrimEnd("/"c))
+        Do Until File.Exists(Path.Combine(Repository, "start.sh"))
+            Repository = Path.GetDirectoryName(Repository.TrimEnd("/"c))
         Loop
-        Server = Process.Start(New ProcessStartInfo("bash", "-c ""exec bash start.sh '" & Root & "' " & port & " > '" & Root & ".log' 2>&1""") With {.WorkingDirectory = repository, .UseShellExecute = False})
+        Server = Process.Start(New ProcessStartInfo("bash", "-c ""exec bash start.sh '" & Root & "' " & port & " > '" & Root & ".log' 2>&1""") With {.WorkingDirectory = Repository, .UseShellExecute = False})
 
         Dim visitor As New Browser(Me)
         Dim deadline As Date = Now.AddMinutes(5)
@@ -39,6 +37,14 @@ Public Class Site
         Refused = visitor.Post("install.aspx", "sitename=" & SiteName & "&username=adm&userpassword=" & Password)
         Installed = visitor.Post("install.aspx", "sitename=" & SiteName & "&username=" & Account & "&userpassword=" & Password)
     End Sub
+
+    ''' <summary>A TCP port on 127.0.0.1 that nothing listens on.</summary>
+    Public Shared Function FreePort() As Integer
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+    End Function
 
     ''' <summary>A browser logged in as the site's administrator.</summary>
     Public Function Administrator() As Browser
@@ -53,16 +59,16 @@ Public Class Site
     End Sub
 
     ''' <summary>Posts a guest's comment through the comment form of the page at the path.</summary>
-    Public Shared Sub Comment(ByVal visitor As Browser, ByVal path As String, ByVal author As String, ByVal text As String)
+    Public Shared Function Comment(ByVal visitor As Browser, ByVal path As String, ByVal author As String, ByVal text As String) As Browser.Answer
         Dim post As String = Regex.Match(visitor.Get(path).Body, "name=""postguid"" value=""([^""]+)""").Groups(1).Value
-        visitor.Post("cmd/sendcomment.aspx", "postguid=" & post & "&author=" & author & "&email=" & author & "@example.org&url=&comment=" & text)
-    End Sub
+        Return visitor.Post("cmd/sendcomment.aspx", "postguid=" & post & "&author=" & author & "&email=" & author & "@example.org&url=&comment=" & text)
+    End Function
 
-    ''' <summary>Turns URL rewriting on or off from the settings form, whose next visit writes the rewrite file.</summary>
-    Public Shared Sub Rewriting(ByVal admin As Browser, ByVal enable As Boolean)
-        admin.Get("admin/site_setting.aspx")
-        admin.Post("admin/site_save.aspx", "site_rewrite_enable=" & If(enable, "1", "0"))
-        admin.Get("admin/site_setting.aspx")
+    ''' <summary>Saves settings through the admin settings form (site_setting, site_spam or site_email.aspx), then visits it again, as the save's redirect does.</summary>
+    Public Shared Sub Settings(ByVal admin As Browser, ByVal form As String, ByVal fields As String)
+        admin.Get("admin/" & form)
+        admin.Post("admin/site_save.aspx", fields)
+        admin.Get("admin/" & form)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -71,6 +77,19 @@ Public Class Site
         Directory.Delete(Root, True)
         Directory.Delete(Root & ".nginx", True)
         File.Delete(Root & ".log")
+    End Sub
+End Class
+
+''' <summary>A test class over the started site, with a browser logged in as its administrator and a guest's.</summary>
+Public MustInherit Class SiteVisit
+    Protected ReadOnly Site As Site
+    Protected ReadOnly Admin As Browser
+    Protected ReadOnly Visitor As Browser
+
+    Protected Sub New(ByVal site As Site)
+        Me.Site = site
+        Admin = site.Administrator()
+        Visitor = New Browser(site)
     End Sub
 End Class
 

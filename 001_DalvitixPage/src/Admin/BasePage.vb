@@ -698,7 +698,7 @@ Namespace Admin
         Public Overridable Function SendMailByComment(ByVal comment As Dalvitix.Core.Comment) As Boolean
 
             Dim m As New MailMessage
-            Dim post As Dalvitix.Core.Post = Container.GetArticleList.Load(comment.PostGUID)
+            Dim post As Dalvitix.Core.Post = Container.GetPostList.Load(comment.PostGUID)
             Dim MailAddress As String = post.Author.Email
             If String.IsNullOrEmpty(MailAddress) Then
                 If String.IsNullOrEmpty(Container.Config("SITE_GMAIL_ACCOUNT").Value) Then Return False
@@ -720,7 +720,7 @@ Namespace Admin
         Public Overridable Function SendMailBySpam(ByVal spam As Dalvitix.Core.Comment) As Boolean
 
             Dim m As New MailMessage
-            Dim post As Dalvitix.Core.Post = Container.GetArticleList.Load(spam.PostGUID)
+            Dim post As Dalvitix.Core.Post = Container.GetPostList.Load(spam.PostGUID)
             Dim MailAddress As String = post.Author.Email
             If String.IsNullOrEmpty(MailAddress) Then
                 If String.IsNullOrEmpty(Container.Config("SITE_GMAIL_ACCOUNT").Value) Then Return False
@@ -882,10 +882,12 @@ Namespace Admin
                 Container.Site.Host = String.Empty
             End If
 
+            ' Insert gives a new article its ID, so whether it is new is noted before the save.
+            Dim isNew As Boolean = (Article.ID = 0)
             Container.GetArticleList.InsertorUpdate(Article)
             Container.Site.Host = String.Copy(hostdirectory)
             If Container.Config("SITE_SENDMAIL_BYPOST").Value Then
-                If Article.ID = 0 Then
+                If isNew Then
                     ' The article is reloaded by GUID, so the mail uses the stored values.
                     Me.SendMailByPost(Container.GetArticleList.Load(Article.GUID))
                 End If

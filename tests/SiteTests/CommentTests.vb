@@ -16,7 +16,7 @@ Public Class CommentTests
     ''' <summary>Publishes an article and answers its address, relative to the site.</summary>
     Private Function Article(ByVal title As String) As String
         Site.Publish(Admin, title, "catalog=Tea&tags=")
-        Return Regex.Match(Visitor.Get("").Body, "<a href=""" & Regex.Escape(Site.Url) & "([^""]+)"">" & title & "</a>").Groups(1).Value
+        Return Link(Visitor.Get("").Body, title)
     End Function
 
     <Fact>

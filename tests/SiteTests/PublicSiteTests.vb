@@ -11,13 +11,6 @@ Public Class PublicSiteTests
         MyBase.New(site)
     End Sub
 
-    ''' <summary>Where the page links the text to, relative to the site.</summary>
-    Private Function Link(ByVal body As String, ByVal text As String) As String
-        Dim found = Regex.Match(body, "<a href=""" & Regex.Escape(Site.Url) & "([^""]*)""[^>]*>" & Regex.Escape(text) & "</a>")
-        Assert.True(found.Success, "no link to " & text)
-        Return found.Groups(1).Value.Replace("&amp;", "&")
-    End Function
-
     ''' <summary>The page without its sidebar, whose modules list the latest posts of every kind.</summary>
     Private Shared Function Main(ByVal body As String) As String
         Return body.Split(New String() {"<div id=""sidebar"">"}, StringSplitOptions.None)(0)

@@ -91,6 +91,13 @@ Public MustInherit Class SiteVisit
         Admin = site.Administrator()
         Visitor = New Browser(site)
     End Sub
+
+    ''' <summary>Where the page links the text to, relative to the site.</summary>
+    Protected Function Link(ByVal body As String, ByVal text As String) As String
+        Dim found = Regex.Match(body, "<a href=""" & Regex.Escape(Site.Url) & "([^""]*)""[^>]*>" & Regex.Escape(text) & "</a>")
+        Assert.True(found.Success, "no link to " & text)
+        Return found.Groups(1).Value.Replace("&amp;", "&")
+    End Function
 End Class
 
 <CollectionDefinition("Site")>

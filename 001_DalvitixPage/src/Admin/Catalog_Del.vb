@@ -78,6 +78,8 @@ Public Class Catalog_Del
         ' This count is of moved articles, not of deleted catalogs.
         context.Session("succeedtip") = "分类已删除,受影响文章" & articles.Count.ToString & "篇"
 
+        ' The default catalog's count follows the articles moved into it.
+        SaveCatalog(CountCatalogs(Container.Catalogs()))
         SaveModules(BuildModules(New Guid() {Container.Modules("catalogs").GUID}))
 
         System_Terminate()

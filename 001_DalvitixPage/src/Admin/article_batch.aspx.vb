@@ -56,6 +56,9 @@ Namespace Admin
 
             Container.EndTransaction()
 
+            ' Catalog and tag counts follow the articles moved or deleted.
+            SaveCatalog(CountCatalogs(Container.Catalogs()))
+            SaveTag(CountTags(Container.Tags()))
             SaveModules(BuildModules(Container.Modules("previous").GUID, _
                                      Container.Modules("catalogs").GUID, _
                                      Container.Modules("archives").GUID, _

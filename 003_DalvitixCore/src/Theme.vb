@@ -151,16 +151,17 @@ Public NotInheritable Class Theme : Inherits BaseTheme
             Dim InThemes As Boolean = IsWithin(Me.FullDirectory, Me.Container.MapPath("~/themes/"))
 
             For Each n As XmlNode In XmlDocument.DocumentElement.SelectNodes("file")
-                ' The path attribute is appended as is; Export writes it with a leading
-                ' backslash, e.g. "d:\themes\blue" and "\template\index.html" give
-                ' "d:\themes\blue\template\index.html".
-                Dim p As String = Me.FullDirectory & n.Attributes("path").Value
-                ' Entries without a backslash, or resolving outside the theme folder, are
+                ' The path attribute is appended to the folder; Export writes it with a leading
+                ' separator, e.g. "d:\themes\blue" and "\template\index.html" give
+                ' "d:\themes\blue\template\index.html". Either separator in it becomes this
+                ' system's, since a package exported on Linux has "/" where Windows has "\".
+                Dim p As String = Me.FullDirectory & n.Attributes("path").Value.Replace("\"c, Path.DirectorySeparatorChar).Replace("/"c, Path.DirectorySeparatorChar)
+                ' Entries without a separator, or resolving outside the theme folder, are
                 ' skipped silently.
-                If InStr(p, "\") > 0 AndAlso InThemes AndAlso IsWithin(p, Me.FullDirectory) Then
-                    Dim i As Integer = InStrRev(p, "\")
+                If InStr(p, Path.DirectorySeparatorChar) > 0 AndAlso InThemes AndAlso IsWithin(p, Me.FullDirectory) Then
+                    Dim i As Integer = InStrRev(p, Path.DirectorySeparatorChar)
 
-                    ' Left keeps the trailing backslash, e.g. "d:\themes\blue\template\".
+                    ' Left keeps the trailing separator, e.g. "d:\themes\blue\template\".
                     ls.Add(Left(p, i))
                     lf.Add(p)
                     ' Every entry is decoded before any folder is created, so bad Base64

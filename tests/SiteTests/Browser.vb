@@ -11,6 +11,8 @@ Public Class Browser
         Public Status As Integer
         Public Location As String
         Public Body As String
+        ''' <summary>The body as sent, for files.</summary>
+        Public Bytes() As Byte
     End Structure
 
     Private ReadOnly Site As Site
@@ -22,7 +24,7 @@ Public Class Browser
     End Sub
 
     Public Function [Get](ByVal path As String) As Answer
-        Return Send(path, Nothing)
+        Return Send(path, Nothing, Nothing)
     End Function
 
     ''' <summary>Posts the form fields, given as "name=value&amp;..." with the values not yet encoded.</summary>
@@ -32,10 +34,25 @@ Public Class Browser
             Dim parts() As String = pair.Split(New Char() {"="c}, 2)
             encoded.Add(Uri.EscapeDataString(parts(0)) & "=" & Uri.EscapeDataString(parts(1)))
         Next
-        Return Send(path, Encoding.UTF8.GetBytes(String.Join("&", encoded)))
+        Return Send(path, Encoding.UTF8.GetBytes(String.Join("&", encoded)), "application/x-www-form-urlencoded")
     End Function
 
-    Private Function Send(ByVal path As String, ByVal form() As Byte) As Answer
+    ''' <summary>Posts a file as the form field, with the other fields ("name=value&amp;..."), as a multipart form.</summary>
+    Public Function Upload(ByVal path As String, ByVal field As String, ByVal fileName As String, ByVal content() As Byte, Optional ByVal fields As String = "") As Answer
+        Dim boundary As String = "----" & Guid.NewGuid.ToString("N")
+        Dim form As New MemoryStream
+        Dim write = Sub(text As String) form.Write(Encoding.UTF8.GetBytes(text), 0, Encoding.UTF8.GetByteCount(text))
+        For Each pair As String In fields.Split(New Char() {"&"c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim parts() As String = pair.Split(New Char() {"="c}, 2)
+            write("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & parts(0) & """" & vbCrLf & vbCrLf & parts(1) & vbCrLf)
+        Next
+        write("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & field & """; filename=""" & fileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+        form.Write(content, 0, content.Length)
+        write(vbCrLf & "--" & boundary & "--" & vbCrLf)
+        Return Send(path, form.ToArray(), "multipart/form-data; boundary=" & boundary)
+    End Function
+
+    Private Function Send(ByVal path As String, ByVal form() As Byte, ByVal type As String) As Answer
         Dim request As HttpWebRequest = CType(WebRequest.Create(Site.Url & path), HttpWebRequest)
         request.CookieContainer = Cookies
         request.AllowAutoRedirect = False
@@ -43,7 +60,7 @@ Public Class Browser
         If Referrer IsNot Nothing Then request.Referer = Referrer
         If form IsNot Nothing Then
             request.Method = "POST"
-            request.ContentType = "application/x-www-form-urlencoded"
+            request.ContentType = type
             Using stream As Stream = request.GetRequestStream()
                 stream.Write(form, 0, form.Length)
             End Using
@@ -58,8 +75,9 @@ Public Class Browser
         End Try
         Referrer = request.RequestUri.AbsoluteUri
         Using response
-            Using reader As New StreamReader(response.GetResponseStream(), Encoding.UTF8)
-                Return New Answer With {.Status = CInt(response.StatusCode), .Location = response.Headers("Location"), .Body = reader.ReadToEnd()}
+            Using body As New MemoryStream
+                response.GetResponseStream().CopyTo(body)
+                Return New Answer With {.Status = CInt(response.StatusCode), .Location = response.Headers("Location"), .Body = Encoding.UTF8.GetString(body.ToArray()), .Bytes = body.ToArray()}
             End Using
         End Using
     End Function

@@ -20,7 +20,11 @@ Public Class Site
     Private ReadOnly Server As Process
 
     Public Sub New()
+        ' start.sh serves on the port, and FastCGI on the next one.
         Dim port As Integer = FreePort()
+        Do Until Free(port + 1)
+            port = FreePort()
+        Loop
         Url = "http://127.0.0.1:" & port & "/"
 
         Do Until File.Exists(Path.Combine(Repository, "start.sh"))
@@ -44,6 +48,17 @@ Public Class Site
         listener.Start()
         FreePort = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
+    End Function
+
+    Private Shared Function Free(ByVal port As Integer) As Boolean
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, port)
+        Try
+            listener.Start()
+            listener.Stop()
+            Return True
+        Catch ex As Sockets.SocketException
+            Return False
+        End Try
     End Function
 
     ''' <summary>A browser logged in as the site's administrator.</summary>

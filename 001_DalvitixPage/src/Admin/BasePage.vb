@@ -301,6 +301,7 @@ Namespace Admin
             Dim nowwidget As Dalvitix.Core.Link = Container.NewLink
             nowwidget.Href = Blog("adminurl") & "theme_widget.aspx?id=" & Context.Server.UrlEncode(Context.Server.UrlEncode(Container.Config("SITE_THEME").Value))
             nowwidget.Name = "配置当前主题侧栏"
+            Sublink5.Add("theme_widget", nowwidget)
 
             Dim nowexport As Dalvitix.Core.Link = Container.NewLink
             nowexport.Href = Blog("adminurl") & "theme_export.aspx?id=" & Context.Server.UrlEncode(Context.Server.UrlEncode(Container.Config("SITE_THEME").Value))

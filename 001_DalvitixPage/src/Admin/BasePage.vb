@@ -607,7 +607,8 @@ Namespace Admin
                             ' GDI+ expects the JPEG Quality parameter as a 64-bit value, which is
                             ' why 90 is passed through CLng rather than as an Integer.
                             ep.Param(0) = New Imaging.EncoderParameter(Imaging.Encoder.Quality, CLng(90))
-                            bm.Save(thumbnail.FullFileName, jpegEncoder, ep)
+                            ' GDI+ gets the path as it is, so its separators are this system's.
+                            bm.Save(thumbnail.FullFileName.Replace("\"c, IO.Path.DirectorySeparatorChar), jpegEncoder, ep)
 
                             thumbnail.ContentType = "image/jpeg"
                             thumbnail.Size = My.Computer.FileSystem.GetFileInfo(thumbnail.FullFileName).Length

@@ -136,9 +136,12 @@ Public Class CommentTests
                     Next
                 End If
             Loop
-            Assert.Contains(mails, Function(m) m.StartsWith("admin@gmail.com <html><body>Notes on Mailed Cup<br/>"))
-            Assert.Contains(mails, Function(m) m.StartsWith("admin@gmail.com 访客:Asker") AndAlso m.Contains("请回信"))
-            Assert.Contains(mails, Function(m) m.StartsWith("admin@gmail.com 访客:Spammer") AndAlso m.Contains("http://d.example"))
+            ' Notices go to the author's e-mail, or to the mail account when the author has none.
+            Dim author = Regex.Match(Admin.Get("admin/user_edit.aspx").Body, "name=""email"" value=""([^""]*)""").Groups(1).Value
+            If author = "" Then author = "admin@gmail.com"
+            Assert.Contains(mails, Function(m) m.StartsWith(author & " <html><body>Notes on Mailed Cup<br/>"))
+            Assert.Contains(mails, Function(m) m.StartsWith(author & " 访客:Asker") AndAlso m.Contains("请回信"))
+            Assert.Contains(mails, Function(m) m.StartsWith(author & " 访客:Spammer") AndAlso m.Contains("http://d.example"))
             Assert.Contains(mails, Function(m) m.StartsWith("Asker@example.org 已回信"))
         Finally
             Site.Settings(Admin, "site_email.aspx", "site_sendmail_bypost=0&site_sendmail_bycomment=0&site_sendmail_byspam=0&site_sendmail_torevert=0&site_gmail_account=&site_gmail_password=")

@@ -175,6 +175,7 @@ Public Class PublicSiteTests
                 Dim home = Visitor.Get("")
                 Dim pages As New List(Of String) From {home.Body, Visitor.Get(Link(home.Body, "Linked Everywhere")).Body}
                 Assert.Contains(Site.Url & If(rewriting, "post/", "cmd/article_single.ashx?id="), home.Body)
+                Assert.Equal(rewriting, IO.File.ReadAllText(IO.Path.Combine(Site.Root, "App_Data/rewrite.config")).Contains("post/([0-9]+)"))
                 For Each body In pages
                     For Each found As Match In Regex.Matches(body, "href=""" & Regex.Escape(Site.Url) & "([^""#]*)")
                         Dim path = found.Groups(1).Value.Replace("&amp;", "&")

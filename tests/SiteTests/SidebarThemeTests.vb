@@ -17,11 +17,6 @@ Public Class SidebarThemeTests
         Return Regex.Match(Admin.Get("admin/module_list.aspx").Body, "module_edit.aspx\?id=(\d+)"">[^<]*</a></td><td>" & idName & "<").Groups(1).Value
     End Function
 
-    ''' <summary>The tip the list shows after a change.</summary>
-    Private Function Tip(ByVal list As String) As String
-        Return Regex.Match(Admin.Get(list).Body, "<div class=""(?:succeed|warn)tip"">([^<]*)</div>").Groups(1).Value
-    End Function
-
     <Fact>
     Public Sub ModulesAreSavedShownAndDeletedExceptSystemOnes()
         Dim aboutme = ModuleId("aboutme")

@@ -107,6 +107,11 @@ Public MustInherit Class SiteVisit
         Visitor = New Browser(site)
     End Sub
 
+    ''' <summary>The tip an admin page shows after a change.</summary>
+    Protected Function Tip(ByVal page As String) As String
+        Return Regex.Match(Admin.Get(page).Body, "<div class=""(?:succeed|warn)tip"">([^<]*)</div>").Groups(1).Value
+    End Function
+
     ''' <summary>Where the page links the text to, relative to the site.</summary>
     Protected Function Link(ByVal body As String, ByVal text As String) As String
         Dim found = Regex.Match(body, "<a href=""" & Regex.Escape(Site.Url) & "([^""]*)""[^>]*>" & Regex.Escape(text) & "</a>")

@@ -9,11 +9,6 @@ Public Class ContentAdminTests
         MyBase.New(site)
     End Sub
 
-    ''' <summary>The id of the row the admin list links the text to its editor from.</summary>
-    Private Function Id(ByVal list As String, ByVal text As String) As String
-        Return Regex.Match(Admin.Get(list).Body, "_edit\.aspx\?id=(\d+)"">" & Regex.Escape(text) & "<").Groups(1).Value
-    End Function
-
     ''' <summary>The count the catalogs module of the home page shows for the catalog.</summary>
     Private Function Count(ByVal catalog As String) As String
         Return Regex.Match(Visitor.Get("").Body, ">" & Regex.Escape(catalog) & "</a><span>\((\d+)\)</span>").Groups(1).Value

@@ -29,11 +29,6 @@ Public Class GalleryTests
         Admin.Upload("admin/upload_send.aspx", "file", name, content, If(gallery = "", "", "id=" & gallery))
     End Sub
 
-    ''' <summary>The id of the gallery the admin gallery list shows with the name.</summary>
-    Private Function GalleryId(ByVal name As String) As String
-        Return Regex.Match(Admin.Get("admin/gallery_list.aspx").Body, "gallery_edit.aspx\?id=(\d+)"">" & name & "<").Groups(1).Value
-    End Function
-
     <Fact>
     Public Sub FilesAndImagesAreUploadedWithThumbnails()
         Send("brewing-notes.txt", Encoding.UTF8.GetBytes("steep for three minutes"))
@@ -93,7 +88,7 @@ Public Class GalleryTests
         Admin.Get("admin/gallery_edit.aspx")
         Admin.Post("admin/gallery_save.aspx", "id=0&name=First Flush&intro=Spring leaves&date=&time=")
         Assert.Contains("<div class=""succeedtip"">相册新建成功</div>", Admin.Get("admin/gallery_list.aspx").Body)
-        Dim gallery = GalleryId("First Flush")
+        Dim gallery = Id("admin/gallery_list.aspx", "First Flush")
         Send("flush.png", Picture(260, 200), gallery)
         Assert.Contains(">First Flush</a> (1)", Admin.Get("admin/gallery_list.aspx").Body)
 
@@ -119,14 +114,14 @@ Public Class GalleryTests
 
         Admin.Get("admin/gallery_del.aspx?id=" & gallery)
         Assert.Contains("<div class=""succeedtip"">相册已删除,受影响评论0条,受影响图片1张</div>", Admin.Get("admin/gallery_list.aspx").Body)
-        Assert.Equal("", GalleryId("Second Flush"))
+        Assert.Equal("", Id("admin/gallery_list.aspx", "Second Flush"))
     End Sub
 
     <Fact>
     Public Sub PublicGalleryPagesShowTheImagesAndComments()
         Admin.Get("admin/gallery_edit.aspx")
         Admin.Post("admin/gallery_save.aspx", "id=0&name=Tea Garden&intro=Rows of bushes&date=&time=")
-        Send("garden.png", Picture(240, 240), GalleryId("Tea Garden"))
+        Send("garden.png", Picture(240, 240), Id("admin/gallery_list.aspx", "Tea Garden"))
 
         Dim galleries = Visitor.Get("cmd/gallery_list.ashx?page=default").Body
         Assert.Matches("<img src=""[^""]+\.jpg"" alt=""Tea Garden"" /></a><br /><a [^>]+>Tea Garden</a> \(1\)", galleries)

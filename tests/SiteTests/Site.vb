@@ -107,6 +107,11 @@ Public MustInherit Class SiteVisit
         Visitor = New Browser(site)
     End Sub
 
+    ''' <summary>The id of the row the admin list links the text to its editor from.</summary>
+    Protected Function Id(ByVal list As String, ByVal text As String) As String
+        Return Regex.Match(Admin.Get(list).Body, "_edit\.aspx\?id=(\d+)"">" & Regex.Escape(text) & "<").Groups(1).Value
+    End Function
+
     ''' <summary>The tip an admin page shows after a change.</summary>
     Protected Function Tip(ByVal page As String) As String
         Return Regex.Match(Admin.Get(page).Body, "<div class=""(?:succeed|warn)tip"">([^<]*)</div>").Groups(1).Value

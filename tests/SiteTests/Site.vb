@@ -13,7 +13,7 @@ Public Class Site
     Public Const SiteName As String = "Test Blog", Account As String = "admin", Password As String = "secret12"
     Public ReadOnly Url As String
     ''' <summary>The checkout the site is built from, found by its start.sh.</summary>
-    Public ReadOnly Repository As String = AppDomain.CurrentDomain.BaseDirectory
+    Public ReadOnly Repository As String = Path.GetDirectoryName(GetType(Site).Assembly.Location)
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "dalvitix-" & Guid.NewGuid.ToString("N"))
     ''' <summary>What install.aspx answered to a form with a 3-character account, then to the good form.</summary>
     Public ReadOnly Refused, Installed As Browser.Answer

@@ -27,8 +27,16 @@ Public Class Container
         End Get
     End Property
 
+    ''' <summary>
+    ''' The theme that SITE_THEME names now, loaded again once that setting changes.
+    ''' </summary>
     Public Overrides ReadOnly Property Theme As Core.Theme
         Get
+            If FTheme.SlugName <> Config("SITE_THEME").Value Then
+                FTheme = New Core.Theme(Me)
+                FTheme.Load(New IO.DirectoryInfo(MapPath("~/themes/" & Config("SITE_THEME").Value)))
+                FTheme.GetTemplates()
+            End If
             Return FTheme
         End Get
     End Property
@@ -36,8 +44,9 @@ Public Class Container
 #Region "Start and end"
     ''' <summary>
     ''' Loads the settings, opens the database when it exists and chooses the site whose SlugName
-    ''' is the request's host, else the first one; then the site's own settings, the URL tables and
-    ''' the theme.
+    ''' is the request's host, else the first one; then the site's own settings and the URL tables.
+    ''' The theme loads when first read.
+
     ''' </summary>
     Public Overrides Sub Initialize()
         Dim resource As New ResourceManager("Dalvitix.Core.Resource", Reflection.Assembly.Load("Dalvitix.Core"))
@@ -54,6 +63,8 @@ Public Class Container
         If IO.File.Exists(path) Then
             Connection = New SQLiteConnection("Data Source=" & path)
             Connection.Open()
+            ' Dalvitix.Portal closes it when the request ends, should a handler throw before Terminate.
+            If request IsNot Nothing Then HttpContext.Current.Items(Me) = Connection
             Dim sites = New SiteList(Me).Rows.Read(Nothing, Nothing)
             If request IsNot Nothing Then FSite = sites.Find(Function(s) s.SlugName = request.Url.Host.ToLower)
             If FSite Is Nothing AndAlso sites.Count > 0 Then FSite = sites(0)
@@ -75,8 +86,6 @@ Public Class Container
         LanguageConfig = settings("language_config")
 
         FTheme = New Core.Theme(Me)
-        FTheme.Load(New IO.DirectoryInfo(MapPath("~/themes/" & Config("SITE_THEME").Value)))
-        FTheme.GetTemplates()
     End Sub
 
     ''' <summary>

@@ -16,6 +16,7 @@ Public Class RewriteModule
 
     Public Sub Init(ByVal application As HttpApplication) Implements IHttpModule.Init
         AddHandler application.BeginRequest, AddressOf BeginRequest
+        AddHandler application.EndRequest, AddressOf EndRequest
     End Sub
 
     Private Sub BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
@@ -41,6 +42,17 @@ Public Class RewriteModule
         Next
     End Sub
 
+    ''' <summary>
+    ''' Closes each storage container that the request opened, with its open transaction rolled
+    ''' back, when a handler threw before its own Terminate.
+    ''' </summary>
+    Private Sub EndRequest(ByVal sender As Object, ByVal e As EventArgs)
+        For Each opened In CType(sender, HttpApplication).Context.Items.Keys.OfType(Of Core.Container)().ToList
+            opened.Dispose()
+        Next
+    End Sub
+
     Public Sub Dispose() Implements IHttpModule.Dispose
+
     End Sub
 End Class

@@ -65,11 +65,18 @@ Public Class ContentAdminTests
         Site.Comment(Visitor, url, "Mourner", "再见了")
         Assert.Equal("1", Count("Doomed Shelf"))
 
-        Assert.Equal("/admin/article_list.aspx", Admin.Get("admin/article_del.aspx?id=" & Id("admin/article_list.aspx?s=Doomed", "Doomed Cup")).Location)
+        Dim delete = "admin/article_del.aspx?id=" & Id("admin/article_list.aspx?s=Doomed", "Doomed Cup")
+        Assert.Equal("/admin/article_list.aspx", Admin.Get(delete).Location)
         Assert.Contains("<div class=""succeedtip"">文章已删除,受影响评论1条</div>", Admin.Get("admin/article_list.aspx").Body)
         Assert.Equal(404, Visitor.Get(url).Status)
         Assert.DoesNotContain("再见了", Admin.Get("admin/comment_list.aspx").Body)
         Assert.Equal("0", Count("Doomed Shelf"))
+
+        ' The stale link throws in its transaction; the request's end must still free the database.
+        Assert.Equal(500, Admin.Get(delete).Status)
+        Site.Publish(Admin, "Reborn Cup", "catalog=Doomed Shelf&tags=")
+        Assert.Equal("1", Count("Doomed Shelf"))
+
     End Sub
 
     <Fact>

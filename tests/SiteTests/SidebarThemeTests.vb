@@ -105,6 +105,7 @@ Public Class SidebarThemeTests
         Admin.Upload("admin/theme_upload.aspx", "dti", "copper.dti", copy.ToArray())
         Assert.Equal("主题上传成功", Tip("admin/theme_list.aspx"))
         Assert.True(File.Exists(Path.Combine(Site.Root, "themes/copper/template/index.html")))
+        File.WriteAllText(Path.Combine(Site.Root, "themes/copper/template/mod_navbar.html"), "<div id=""copper-nav"">$list$</div>")
         Assert.Contains("主题已存在,是否要覆盖?", Admin.Upload("admin/theme_upload.aspx", "dti", "default.dti", export).Body)
         Assert.Equal("/admin/theme_list.aspx", Admin.Get("admin/theme_upload.aspx?confirm=ok").Location)
 
@@ -112,14 +113,17 @@ Public Class SidebarThemeTests
         Try
             Assert.Equal("主题已切换,已设置为copper主题", Tip("admin/theme_list.aspx"))
             Assert.Contains(Site.Url & "themes/copper/style/style.css", Visitor.Get("").Body)
+            Assert.Contains("<div id=""copper-nav"">", Visitor.Get("").Body)
             Assert.Contains("正在使用的主题不能删除", Admin.Get("admin/theme_del.aspx?id=copper").Body)
             Admin.Get("admin/theme_switch.aspx?id=nosuchtheme")
             Assert.Equal("主题不存在", Tip("admin/theme_list.aspx"))
         Finally
             Admin.Get("admin/theme_switch.aspx?id=default")
         End Try
+        Assert.DoesNotContain("copper-nav", Visitor.Get("").Body)
         Admin.Get("admin/theme_list.aspx")
         Admin.Get("admin/theme_del.aspx?id=copper")
+
         Assert.Equal("主题已删除", Tip("admin/theme_list.aspx"))
         Assert.False(Directory.Exists(Path.Combine(Site.Root, "themes/copper")))
     End Sub

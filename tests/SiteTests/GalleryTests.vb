@@ -89,12 +89,21 @@ Public Class GalleryTests
         Admin.Post("admin/gallery_save.aspx", "id=0&name=First Flush&intro=Spring leaves&date=&time=")
         Assert.Contains("<div class=""succeedtip"">相册新建成功</div>", Admin.Get("admin/gallery_list.aspx").Body)
         Dim gallery = Id("admin/gallery_list.aspx", "First Flush")
+        ' A gallery without images has no cover to show.
+        Assert.DoesNotContain("src=""""", Admin.Get("admin/gallery_list.aspx").Body)
+        Assert.DoesNotContain("src=""""", Visitor.Get("cmd/gallery_list.ashx?page=default").Body)
         Send("flush.png", Picture(260, 200), gallery)
         Assert.Contains(">First Flush</a> (1)", Admin.Get("admin/gallery_list.aspx").Body)
 
         Dim edit = Admin.Get("admin/gallery_edit.aspx?id=" & gallery).Body
         Dim image = Regex.Match(edit, "name=""cover"" value=""(\d+)""").Groups(1).Value
-        Admin.Post("admin/gallery_save.aspx", "id=" & gallery & "&name=Second Flush&intro=Summer leaves&cover=" & image & "&date=&time=")
+        Admin.Post("admin/gallery_save.aspx", "id=" & gallery & "&name=First Flush&intro=Spring leaves&cover=" & image & "&coverid=0&date=&time=")
+        ' Renamed alone, as the form posts it when no other cover is picked.
+        edit = Admin.Get("admin/gallery_edit.aspx?id=" & gallery).Body
+        Assert.Contains("name=""cover"" value="""" checked=""checked""", edit)
+        Dim cover = Regex.Match(edit, "name=""coverid"" value=""(\d+)""").Groups(1).Value
+        Assert.Equal(image, cover)
+        Admin.Post("admin/gallery_save.aspx", "id=" & gallery & "&name=Second Flush&intro=Summer leaves&cover=&coverid=" & cover & "&date=&time=")
         Assert.Contains("name=""name"" value=""Second Flush""", Admin.Get("admin/gallery_edit.aspx?id=" & gallery).Body)
 
         Admin.Get("admin/gallery_list.aspx")
@@ -112,9 +121,22 @@ Public Class GalleryTests
         Assert.DoesNotContain("name=""sort"" value=""" & image & """", Admin.Get("admin/gallery_sort.aspx").Body)
         Assert.Contains("alt=""flush.png""", Admin.Get("admin/gallery_view.aspx").Body)
 
-        Admin.Get("admin/gallery_del.aspx?id=" & gallery)
-        Assert.Contains("<div class=""succeedtip"">相册已删除,受影响评论0条,受影响图片1张</div>", Admin.Get("admin/gallery_list.aspx").Body)
+        ' Deleted with more images than a page of the list holds, every one is left to sorting.
+        Send("second.png", Picture(120, 100), gallery)
+        Dim second = Regex.Match(Admin.Get("admin/gallery_edit.aspx?id=" & gallery).Body, "name=""cover"" value=""((?!" & image & """)\d+)""").Groups(1).Value
+        Site.Settings(Admin, "site_setting.aspx", "site_blog_list_count=1")
+        Try
+            Admin.Get("admin/gallery_del.aspx?id=" & gallery)
+            Assert.Contains("<div class=""succeedtip"">相册已删除,受影响评论0条,受影响图片2张</div>", Admin.Get("admin/gallery_list.aspx").Body)
+        Finally
+            Site.Settings(Admin, "site_setting.aspx", "site_blog_list_count=10")
+        End Try
+
         Assert.Equal("", Id("admin/gallery_list.aspx", "Second Flush"))
+        Dim sort = Admin.Get("admin/gallery_sort.aspx").Body
+        Assert.Contains("name=""sort"" value=""" & image & """", sort)
+        Assert.Contains("name=""sort"" value=""" & second & """", sort)
+
     End Sub
 
     <Fact>

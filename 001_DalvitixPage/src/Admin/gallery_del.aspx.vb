@@ -54,7 +54,7 @@ Public Class Gallery_Del
         ' Uploads are collected while the galleries still exist.
         For Each galleryPost In galleries
             _gallery = Container.GetGalleryList().Load(galleryPost)
-            _gallery.GetUploads(1, 0, Nothing)
+            _gallery.GetUploads(-1, 0, Nothing)
             For Each uploadItem In _gallery.UploadList.Items
                 uploadlist.Add(uploadItem)
             Next

@@ -47,7 +47,9 @@ Namespace Content
                     hs.Add("delurl", Blog("adminurl") & "gallery_del.aspx?id=" & gallery.ID.ToString)
                     hs.Add("date", Functions.Current.XmlEncode(gallery.CreateTime.ToString("d")))
                     hs.Add("status", gallery.Status)
-                    hs.Add("coverurl", gallery.CoverUrl)
+                    ' Left out when empty: a template's $if$ takes an empty string as set.
+                    If gallery.CoverUrl <> "" Then hs.Add("coverurl", gallery.CoverUrl)
+
                     galleryhs.Add(hs)
                     ' odd starts at False and flips per gallery: first False, second True, third
                     ' False.

@@ -46,7 +46,6 @@ Public Class Container
     ''' Loads the settings, opens the database when it exists and chooses the site whose SlugName
     ''' is the request's host, else the first one; then the site's own settings and the URL tables.
     ''' The theme loads when first read.
-
     ''' </summary>
     Public Overrides Sub Initialize()
         Dim resource As New ResourceManager("Dalvitix.Core.Resource", Reflection.Assembly.Load("Dalvitix.Core"))

@@ -53,6 +53,5 @@ Public Class RewriteModule
     End Sub
 
     Public Sub Dispose() Implements IHttpModule.Dispose
-
     End Sub
 End Class

@@ -76,7 +76,6 @@ Public Class ContentAdminTests
         Assert.Equal(500, Admin.Get(delete).Status)
         Site.Publish(Admin, "Reborn Cup", "catalog=Doomed Shelf&tags=")
         Assert.Equal("1", Count("Doomed Shelf"))
-
     End Sub
 
     <Fact>

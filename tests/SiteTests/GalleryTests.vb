@@ -131,12 +131,10 @@ Public Class GalleryTests
         Finally
             Site.Settings(Admin, "site_setting.aspx", "site_blog_list_count=10")
         End Try
-
         Assert.Equal("", Id("admin/gallery_list.aspx", "Second Flush"))
         Dim sort = Admin.Get("admin/gallery_sort.aspx").Body
         Assert.Contains("name=""sort"" value=""" & image & """", sort)
         Assert.Contains("name=""sort"" value=""" & second & """", sort)
-
     End Sub
 
     <Fact>

@@ -123,7 +123,6 @@ Public Class SidebarThemeTests
         Assert.DoesNotContain("copper-nav", Visitor.Get("").Body)
         Admin.Get("admin/theme_list.aspx")
         Admin.Get("admin/theme_del.aspx?id=copper")
-
         Assert.Equal("主题已删除", Tip("admin/theme_list.aspx"))
         Assert.False(Directory.Exists(Path.Combine(Site.Root, "themes/copper")))
     End Sub

@@ -51,8 +51,8 @@ Public Class Gallery_List
                 _post.Add("date", Dalvitix.Common.Functions.Current.XmlEncode(_galleryinfo.CreateTime.ToString("d")))
                 _post.Add("status", _galleryinfo.Status)
                 ' Left out when empty: a template's $if$ takes an empty string as set.
-                If _galleryinfo.CoverUrl <> "" Then _post.Add("coverurl", _galleryinfo.CoverUrl)
-
+                Dim coverUrl As String = _galleryinfo.CoverUrl
+                If coverUrl <> "" Then _post.Add("coverurl", coverUrl)
                 ' SITE_DEFAULT_GALLERY holds a GUID string, and Gallery_Setdefault stores the
                 ' GUID, not the ID. The Guid constructor throws if the value is not in GUID
                 ' format.

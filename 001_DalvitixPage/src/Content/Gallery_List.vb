@@ -48,8 +48,8 @@ Namespace Content
                     hs.Add("date", Functions.Current.XmlEncode(gallery.CreateTime.ToString("d")))
                     hs.Add("status", gallery.Status)
                     ' Left out when empty: a template's $if$ takes an empty string as set.
-                    If gallery.CoverUrl <> "" Then hs.Add("coverurl", gallery.CoverUrl)
-
+                    Dim coverUrl As String = gallery.CoverUrl
+                    If coverUrl <> "" Then hs.Add("coverurl", coverUrl)
                     galleryhs.Add(hs)
                     ' odd starts at False and flips per gallery: first False, second True, third
                     ' False.

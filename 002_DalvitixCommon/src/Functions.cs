@@ -33,7 +33,7 @@ namespace Dalvitix.Common
 		{
 			byte[] @bytes;
 			SHA256Managed sha256m = new SHA256Managed();
-			@bytes = sha256m.ComputeHash(Encoding.ASCII.GetBytes(s));
+			@bytes = sha256m.ComputeHash(Encoding.UTF8.GetBytes(s));
 			return BitConverter.ToString(@bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA256(Stream Stream)
@@ -54,7 +54,7 @@ namespace Dalvitix.Common
 		{
 			byte[] @bytes;
 			SHA512Managed sha512m = new SHA512Managed();
-			@bytes = sha512m.ComputeHash(Encoding.ASCII.GetBytes(s));
+			@bytes = sha512m.ComputeHash(Encoding.UTF8.GetBytes(s));
 			return BitConverter.ToString(@bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA512(Stream Stream)
@@ -74,7 +74,7 @@ namespace Dalvitix.Common
 		public virtual string SHA1(string s)
 		{
 			SHA1CryptoServiceProvider sha1m = new SHA1CryptoServiceProvider();
-			byte[] bytes = sha1m.ComputeHash(Encoding.ASCII.GetBytes(s));
+			byte[] bytes = sha1m.ComputeHash(Encoding.UTF8.GetBytes(s));
 			return BitConverter.ToString(bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA1(Stream Stream)
@@ -92,7 +92,7 @@ namespace Dalvitix.Common
 		public virtual string MD5(string s)
 		{
 			MD5CryptoServiceProvider md5 = new MD5CryptoServiceProvider();
-			byte[] bytes = md5.ComputeHash(Encoding.ASCII.GetBytes(s));
+			byte[] bytes = md5.ComputeHash(Encoding.UTF8.GetBytes(s));
 			return BitConverter.ToString(bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string MD5(Stream Stream)
@@ -112,11 +112,11 @@ namespace Dalvitix.Common
 			string tPattern = pattern.ToLower();
 			if (tPattern == "[email]")
 			{
-				pattern = @"^([0-9a-zA-Z]([-.\w]*[0-9a-zA-Z])*@([0-9a-zA-Z][-\w]*\.)+[a-zA-Z]*)$";
+				pattern = @"^([0-9a-zA-Z]([-.\w]*[0-9a-zA-Z])?@([0-9a-zA-Z][-\w]*\.)+[a-zA-Z]*)$";
 			}
 			else if (tPattern == "[url]")
 			{
-				pattern = "^[a-zA-z]+://[^ '\":\\(\\)\\f\\n\\r\\t\\v]+?/*$";
+				pattern = "^[a-zA-Z]+://[^ '\":\\(\\)\\f\\n\\r\\t\\v]+?/*$";
 			}
 			else if (tPattern == "[name]")
 			{
@@ -407,13 +407,16 @@ namespace Dalvitix.Common
 			byte[] DESKey, DESIV, Buffer;
 			DESKey = Encoding.ASCII.GetBytes(strDESKey);
 			DESIV = Encoding.ASCII.GetBytes(strDESIV);
-			Buffer = Encoding.Unicode.GetBytes(strCipher);
+			// Each character holds two bytes of the cipher text, as DESEncrypt packed them.
+			Buffer = new byte[strCipher.Length * 2];
+			System.Buffer.BlockCopy(strCipher.ToCharArray(), 0, Buffer, 0, Buffer.Length);
 			CryptoStream CStream;
 			DESCryptoServiceProvider DESProvider = new DESCryptoServiceProvider();
 			MemoryStream MStream = new MemoryStream(Buffer);
 			CStream = new CryptoStream(MStream, DESProvider.CreateDecryptor(DESKey, DESIV), CryptoStreamMode.Read);
 			StreamReader SReader = new StreamReader(CStream);
-			string strPlain = SReader.ReadLine();
+			// Every line is read; only the line break that DESEncrypt's WriteLine added is dropped.
+			string strPlain = Regex.Replace(SReader.ReadToEnd(), "\r?\n\\z", string.Empty);
 			SReader.Close();
 			CStream.Close();
 			MStream.Close();
@@ -434,7 +437,11 @@ namespace Dalvitix.Common
 			CStream.Close();
 			Buffer = MStream.ToArray();
 			MStream.Close();
-			return Encoding.Unicode.GetString(Buffer);
+			// The bytes are packed two to a character as they stand, since a UTF-16 decoder
+			// would replace those that form no valid character.
+			char[] chars = new char[Buffer.Length / 2];
+			System.Buffer.BlockCopy(Buffer, 0, chars, 0, Buffer.Length);
+			return new string(chars);
 		}
 		public virtual string CloseHtml(string s)
 		{

@@ -53,6 +53,9 @@ namespace Dalvitix.Common
 			}
 			set
 			{
+				// The entry under the key, if any, is replaced.
+				if (Value.ContainsKey(key))
+					Remove(Value[key]);
 				Add(value);
 			}
 		}
@@ -96,7 +99,12 @@ namespace Dalvitix.Common
 		{
 			ItemConfig<T> r = new ItemConfig<T>();
 			foreach (T item in Values)
-				r.Add((T)new Item(string.Copy(item.Name), string.Copy(item.Value)));
+			{
+				T copy = System.Activator.CreateInstance<T>();
+				copy.Name = string.Copy(item.Name);
+				copy.Value = string.Copy(item.Value);
+				r.Add(copy);
+			}
 			return r;
 		}
 		public virtual ItemConfig<T> LoadFile(string newFileName)

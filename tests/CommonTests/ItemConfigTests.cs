@@ -31,6 +31,22 @@ public class ItemConfigTests
 		Assert.Equal(c.Serialize(), Sample().Serialize());
 	}
 
+	class Setting : Item
+	{
+	}
+
+	[Fact]
+	public void IndexerReplacesTheItemOfItsKeyAndCloneKeepsTheItemType()
+	{
+		ItemConfig<Item> c = Sample();
+		c["SITE_THEME"] = new Item("SITE_THEME", "copper");
+		Assert.Equal(3, c.Count);
+		Assert.Equal("copper", c["SITE_THEME"].Value);
+
+		ItemConfig<Setting> settings = new ItemConfig<Setting>(new Setting { Name = "SITE_NAME", Value = "Blog" });
+		Assert.Equal("Blog", settings.Clone()["SITE_NAME"].Value);
+	}
+
 	[Fact]
 	public void RemoveByNameDropsTheItemFromKeysAndXml()
 	{

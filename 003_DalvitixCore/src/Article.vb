@@ -220,7 +220,7 @@ Partial Public MustInherit Class Article
     Public Overridable ReadOnly Property HrefName() As String
         Get
             ' Url is recomputed from the templates on each call.
-            Return String.Copy("<a href=""" & Url & """>" & Name & "</a>")
+            Return String.Copy("<a href=""" & Url & """>" & Functions.Current.XmlEncode(Name) & "</a>")
         End Get
     End Property
 

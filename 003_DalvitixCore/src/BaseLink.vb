@@ -249,12 +249,13 @@ Public MustInherit Class BaseLink
             Return FMeta
         End Get
         Set(ByVal value As String)
-            ' Setting an empty string or Nothing leaves MetaItem as it was, so the next read
-            ' returns the old metadata, not the empty value. A non-empty value replaces
+            ' Setting an empty string or Nothing clears MetaItem. A non-empty value replaces
             ' MetaItem with a newly parsed config.
             FMeta = value
             If Not String.IsNullOrEmpty(FMeta) Then
                 MetaItem = New ItemConfig(Of Common.Item)().LoadString(FMeta)
+            Else
+                MetaItem = New ItemConfig(Of Common.Item)()
             End If
 
         End Set

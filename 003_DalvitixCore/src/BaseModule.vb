@@ -243,10 +243,9 @@ Public MustInherit Class BaseModule
 	Public Overridable Property Meta() As String Implements IModule.Meta
 		Set(ByVal value As String)
 			Me.FMeta = value
-			' Only a non-empty string is parsed. Assigning Nothing or String.Empty stores it
-			' in FMeta but leaves MetaItem as it was, so the getter then rebuilds the text
-			' from those earlier items.
-			If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta)
+			' Only a non-empty string is parsed. Assigning Nothing or String.Empty clears
+			' MetaItem, so the getter then reads String.Empty.
+			If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta) Else Me.MetaItem = New ItemConfig(Of Item)()
 		End Set
 		Get
                ' The getter never returns the raw assigned text. It re-serializes MetaItem on

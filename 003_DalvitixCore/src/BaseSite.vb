@@ -328,9 +328,8 @@ Public MustInherit Class BaseSite
 	Public Overridable Property Meta() As String Implements ISite.Meta
 		Set(ByVal value As String)
 			Me.FMeta = value
-               ' Only a non-empty string is parsed. Nothing or String.Empty leaves MetaItem
-               ' unchanged, so the previous items still serialize on the next read.
-               If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta)
+               ' Only a non-empty string is parsed. Nothing or String.Empty clears MetaItem.
+               If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta) Else Me.MetaItem = New ItemConfig(Of Item)()
 		End Set
 		Get
                ' An empty MetaItem always reads as String.Empty. Otherwise the text is rebuilt

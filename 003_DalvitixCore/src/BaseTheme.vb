@@ -242,9 +242,8 @@ Public MustInherit Class BaseTheme
 	Public Overridable Property Meta() As String Implements ITheme.Meta
 		Set(ByVal value As String)
 			Me.FMeta = value
-               ' Only a non-empty string is parsed. Nothing or String.Empty leaves MetaItem
-               ' untouched, so older items remain visible through the getter.
-               If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta)
+               ' Only a non-empty string is parsed. Nothing or String.Empty clears MetaItem.
+               If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta) Else Me.MetaItem = New ItemConfig(Of Item)()
 		End Set
 		Get
                ' An empty MetaItem reads as String.Empty. Otherwise the items are serialized on

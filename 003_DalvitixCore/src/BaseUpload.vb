@@ -260,9 +260,9 @@ Public MustInherit Class BaseUpload
 	Public Overridable Property Meta() As String Implements IUpLoad.Meta
 		Set(ByVal value As String)
 			Me.FMeta = value
-               ' Only a non-empty string is parsed. Assigning Nothing or String.Empty keeps the
-               ' earlier MetaItem, so the getter keeps returning its serialization.
-               If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta)
+               ' Only a non-empty string is parsed. Assigning Nothing or String.Empty clears
+               ' MetaItem.
+               If Not String.IsNullOrEmpty(Me.FMeta) Then Me.MetaItem = New ItemConfig(Of Item)().LoadString(Me.FMeta) Else Me.MetaItem = New ItemConfig(Of Item)()
 		End Set
 		Get
                ' An empty MetaItem reads as String.Empty. Otherwise the items are serialized

@@ -23,7 +23,7 @@ Partial Public MustInherit Class Catalog
 
     Public Overridable ReadOnly Property HrefName() As String
         Get
-            Return String.Copy("<a href=""" & Me.Url & """>" & Me.Name & "</a>")
+            Return String.Copy("<a href=""" & Me.Url & """>" & Functions.Current.XmlEncode(Me.Name) & "</a>")
         End Get
     End Property
 

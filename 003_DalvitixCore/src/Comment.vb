@@ -22,7 +22,8 @@ Public MustInherit Class Comment
 
     Public Overridable ReadOnly Property HrefName As String
         Get
-            If String.Compare(HomePage, String.Empty) <> 0 Then
+            ' Only a web address is linked; any other scheme leaves the name alone.
+            If HomePage.StartsWith("http://", StringComparison.OrdinalIgnoreCase) OrElse HomePage.StartsWith("https://", StringComparison.OrdinalIgnoreCase) Then
                 Return String.Copy("<a href=""" + Functions.Current.XmlEncode(HomePage) + """ target=""_blank"" rel=""nofollow"">" + Functions.Current.XmlEncode(Name) + "</a>")
             Else
                 Return String.Copy(Functions.Current.XmlEncode(Name))

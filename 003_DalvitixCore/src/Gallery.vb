@@ -42,7 +42,8 @@ Public MustInherit Class Gallery
     End Property
     Public Overridable ReadOnly Property Excerpt As String
         Get
-            Return String.Copy(Content)
+            ' Content holds the cover's number (CoverID); the description is Intro.
+            Return String.Copy(Intro)
         End Get
     End Property
 
@@ -65,7 +66,7 @@ Public MustInherit Class Gallery
 
     Public Overridable ReadOnly Property HrefName As String
         Get
-            Return String.Copy("<a href=""" + Url + """>" + Name + "</a>")
+            Return String.Copy("<a href=""" + Url + """>" + Functions.Current.XmlEncode(Name) + "</a>")
         End Get
     End Property
 

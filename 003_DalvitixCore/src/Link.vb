@@ -56,10 +56,10 @@ Partial Public MustInherit Class Link
             Result += " href=""" + Functions.Current.XmlEncode(Url) + """"
 
             If String.IsNullOrEmpty(Target) = False Then
-                Result += " target=""" + Target + """"
+                Result += " target=""" + Functions.Current.XmlEncode(Target) + """"
             End If
             Result += ">"
-            Result += Name
+            Result += Functions.Current.XmlEncode(Name)
             Result += "</a>"
 
             Return Result

@@ -110,7 +110,7 @@ Public MustInherit Class Page
 
     Public Overridable ReadOnly Property HrefName() As String
         Get
-            Return System.String.Copy("<a href=""" & Url & """>" & Name & "</a>")
+            Return System.String.Copy("<a href=""" & Functions.Current.XmlEncode(Url) & """>" & Functions.Current.XmlEncode(Name) & "</a>")
         End Get
     End Property
 

@@ -156,9 +156,9 @@ Public Class Post
                 Od += 1
                 ' Floor number of the comment. With 25 comments and a page size of 10, page 1
                 ' gives 25 - 10 + 1 = 16 through 25. Page 3 gives 25 - 30 + 1 = -4, so it
-                ' falls back to the position, 1 through 5.
+                ' falls back to the position, 1 through 5, as do all comments (page -1).
                 entry.Od = Me.CommentCount - Page * CInt(Me.Container.Config("SITE_BLOG_COMMENT_COUNT").Value) + Od
-                If entry.Od < 1 Then
+                If entry.Od < 1 OrElse Page = -1 Then
                     entry.Od = Od
                 End If
                 If Not String.IsNullOrEmpty(entry.Replay) Then

@@ -17,7 +17,7 @@ Public MustInherit Class Tag : Inherits BaseCategory
 
     Public Overridable ReadOnly Property HrefName() As String
         Get
-            Return String.Copy("<a href=""" & Me.Url & """>" & Me.Name & "</a>")
+            Return String.Copy("<a href=""" & Me.Url & """>" & Functions.Current.XmlEncode(Me.Name) & "</a>")
         End Get
     End Property
 

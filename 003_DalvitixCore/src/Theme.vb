@@ -57,7 +57,7 @@ Public NotInheritable Class Theme : Inherits BaseTheme
     End Function
     Public ReadOnly Property HrefName() As String
         Get
-            Return String.Copy("<a href=""" & Me.Url & """>" & Me.Name & "</a>")
+            Return String.Copy("<a href=""" & Functions.Current.XmlEncode(Me.Url) & """>" & Functions.Current.XmlEncode(Me.Name) & "</a>")
         End Get
     End Property
 
@@ -146,9 +146,10 @@ Public NotInheritable Class Theme : Inherits BaseTheme
             Dim lf As New List(Of String)
             Dim lb As New List(Of Byte())
 
-            ' The theme folder itself must resolve inside ~/themes/; an id such as "..\x"
-            ' makes every file skipped.
-            Dim InThemes As Boolean = IsWithin(Me.FullDirectory, Me.Container.MapPath("~/themes/"))
+            ' The theme folder itself must resolve to a folder inside ~/themes/; a missing id,
+            ' or one such as "..\x" or ".", makes every file skipped and the load fail.
+            Dim InThemes As Boolean = IsWithin(Me.FullDirectory, Me.Container.MapPath("~/themes/")) AndAlso Not IsWithin(Me.Container.MapPath("~/themes/"), Me.FullDirectory)
+            Dim Written As Boolean = InThemes
 
             For Each n As XmlNode In XmlDocument.DocumentElement.SelectNodes("file")
                 ' The path attribute is appended to the folder; Export writes it with a leading
@@ -186,16 +187,16 @@ Public NotInheritable Class Theme : Inherits BaseTheme
             ' lf and lb are parallel lists; index i pairs a path with its bytes.
             For i As Integer = 0 To lf.Count - 1
                 Try
-                    ' Overwrites existing files; a failed write is swallowed and the rest are
-                    ' still written, and the method still returns True.
+                    ' Overwrites existing files; after a failed write the rest are still
+                    ' written, and the method returns False.
                     My.Computer.FileSystem.WriteAllBytes(lf(i), lb(i), False)
                 Catch ex As Exception
-
+                    Written = False
                 End Try
 
             Next
 
-
+            Return Written
         End If
         Return True
 

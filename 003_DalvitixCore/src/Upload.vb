@@ -99,7 +99,8 @@ Public MustInherit Class Upload
 	End Property
 	Public Overrides ReadOnly Property Url() As String
 		Get
-			Return (Me.Container.Site.Host & Me.Container.Config("SITE_UPLOAD_DIRECTORY").Value & Me.FileName)
+			' The extension comes from the uploaded name, so the address is escaped.
+			Return Uri.EscapeUriString(Me.Container.Site.Host & Me.Container.Config("SITE_UPLOAD_DIRECTORY").Value & Me.FileName)
 		End Get
 	End Property
 	Public Overridable ReadOnly Property SizeText() As String
@@ -195,6 +196,7 @@ Public MustInherit Class Upload
 			Case Else
 				Me.Type = UploadType.Unknown
 		End Select
+		Return Me.Type
 	End Function
 	Public Overrides Property OriginalName() As String
 		Get

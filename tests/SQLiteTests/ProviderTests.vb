@@ -198,6 +198,12 @@ Public Class ModuleAndLinkListTests
             extra.Content = "<p>x</p>"
             C.GetModuleList.InsertorUpdate(extra)
             Assert.Equal("<p>x</p>", C.Modules(14).Content)
+            extra.MetaItem.Add(New Item("note", "kept"))
+            C.GetModuleList.InsertorUpdate(extra)
+            Assert.Contains("kept", C.Modules(14).Meta)
+            extra.Meta = ""
+            C.GetModuleList.InsertorUpdate(extra)
+            Assert.Equal("", C.Modules(14).Meta)
             Assert.True(C.GetModuleList.Del(14))
             Assert.Null(C.Modules("extra"))
         End Using

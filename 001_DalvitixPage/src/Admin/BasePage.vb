@@ -421,6 +421,15 @@ Namespace Admin
         End Sub
 
         ''' <summary>
+        ''' The page the request came from, where a change sends the browser back to; the fallback
+        ''' when the browser sent no referrer.
+        ''' </summary>
+        Public Function Referrer(ByVal fallback As String) As String
+            If IsNothing(Context.Request.UrlReferrer) Then Return fallback
+            Return Context.Request.UrlReferrer.ToString
+        End Function
+
+        ''' <summary>
         ''' Menu must be a key of both MenuLink and SubMenuLink, and a non-empty SubMenu must be a
         ''' key inside SubMenuLink(Menu). The selected entries get an empty Href, so they render as
         ''' a span instead of a link.
@@ -1561,7 +1570,7 @@ Namespace Admin
             ' If the theme folder cannot be loaded, the raw SITE_THEME value is shown without a
             ' link.
             If th.Load(My.Computer.FileSystem.GetDirectoryInfo(Container.MapPath("~\themes\" & Container.Config("SITE_THEME").Value))) Then
-                thstring = "<a href=""" & th.Url & """ target=""_blank"">" & th.Name & "</a>"
+                thstring = "<a href=""" & Functions.Current.XmlEncode(th.Url) & """ target=""_blank"">" & Functions.Current.XmlEncode(th.Name) & "</a>"
             Else
                 thstring = Container.Config("SITE_THEME").Value
             End If

@@ -62,7 +62,7 @@ Public Class Comment_Del
 
         System_Terminate()
 
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("comment_list.aspx"), True)
 
     End Sub
 

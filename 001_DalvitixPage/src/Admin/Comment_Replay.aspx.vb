@@ -22,7 +22,7 @@ Namespace Admin
             Call SaveModules(BuildModules(New Guid() {Container.Modules("comments").GUID}))
 
             Call System_Terminate()
-            context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+            context.Response.Redirect(Referrer("comment_list.aspx"), True)
         End Sub
 
        

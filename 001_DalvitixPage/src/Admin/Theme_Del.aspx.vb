@@ -19,7 +19,7 @@ Namespace Admin
 
 			context.Session("succeedtip") = "主题已删除"
 			System_Terminate()
-			context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+			context.Response.Redirect(Referrer("theme_list.aspx"), True)
 		End Sub
 
 		Private Function GetThemeDirectory(ByVal id As String) As IO.DirectoryInfo

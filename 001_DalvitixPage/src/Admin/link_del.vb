@@ -32,7 +32,7 @@ Namespace Admin
 			context.Session("succeedtip") = "链接已删除"
 			SaveModules(BuildModules(moduleguidlist.ToArray()))
 
-			context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+			context.Response.Redirect(Referrer("module_list.aspx"), True)
 			System_Terminate()
 		End Sub
 	End Class

@@ -101,7 +101,7 @@ Public Class Module_Save
         ' not run.
         Call System_Terminate()
 
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("module_list.aspx"), True)
 
     End Sub
    

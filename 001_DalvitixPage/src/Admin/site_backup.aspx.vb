@@ -24,7 +24,7 @@ Public Class Site_Backup
         ' Overwrite is on, so a second backup on the same day replaces the first.
         My.Computer.FileSystem.CopyFile(fileName, fileNameBackup, True)
         context.Session("succeedtip") = "数据库已备份为dalvitix_" & DateTime.Now.ToString("yyyyMMdd") & ".db"
-        context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+        context.Response.Redirect(Referrer("site_setting.aspx"), True)
 
     End Sub
 

@@ -33,7 +33,7 @@ Public Class Theme_Save
 
         context.Session("succeedtip") = "主题已保存"
         Me.System_Terminate()
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("theme_list.aspx"), True)
     End Sub
 
 End Class

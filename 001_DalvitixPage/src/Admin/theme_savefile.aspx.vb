@@ -26,7 +26,7 @@ Public Class Theme_Savefile
             End If
         End If
         Me.System_Terminate()
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("theme_list.aspx"), True)
     End Sub
 
     Private Shared Function IsInsideDirectory(ByVal baseDirectory As String, ByVal filePath As String) As Boolean

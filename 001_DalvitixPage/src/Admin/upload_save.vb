@@ -60,7 +60,7 @@ Public Class Upload_Save
 
         context.Session("succeedtip") = "附件信息修改成功"
         System_Terminate()
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("upload_list.aspx"), True)
 
     End Sub
 End Class

@@ -61,7 +61,7 @@ Public Class Upload_Send
                          ))
 
         System_Terminate()
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("upload_list.aspx"), True)
     End Sub
 
 End Class

@@ -25,14 +25,14 @@ Public Class User_Save
                 Then
                 context.Session("warntip") = "帐号太长或太短"
                 context.Session("succeedtip") = ""
-                context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                context.Response.Redirect(Referrer("user_edit.aspx"), True)
             End If
             If Functions.Current.CheckAccount(n, "") = True Then
                 user.Name = n
             Else
                 context.Session("warntip") = "帐号必须是限定的字符组合"
                 context.Session("succeedtip") = ""
-                context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                context.Response.Redirect(Referrer("user_edit.aspx"), True)
             End If
         End If
 
@@ -43,14 +43,14 @@ Public Class User_Save
                 If n.Length > CInt(Container.Config("APPLICATION_NAME_MAX").Value) Then
                     context.Session("warntip") = "帐号太长或太短"
                     context.Session("succeedtip") = ""
-                    context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                    context.Response.Redirect(Referrer("user_edit.aspx"), True)
                 End If
                 If Functions.Current.CheckName(n, "") = True Then
                     user.NickName = n
                 Else
                     context.Session("warntip") = "昵称(用户名)必须是限定的字符组合"
                     context.Session("succeedtip") = ""
-                    context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                    context.Response.Redirect(Referrer("user_edit.aspx"), True)
                 End If
             Else
                 user.NickName = String.Empty
@@ -62,14 +62,14 @@ Public Class User_Save
             If n.Length > CInt(Container.Config("APPLICATION_EMAIL_MAX").Value) Then
                 context.Session("warntip") = "邮箱名称太长"
                 context.Session("succeedtip") = ""
-                context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                context.Response.Redirect(Referrer("user_edit.aspx"), True)
             End If
             If Functions.Current.CheckEmail(n, "") = True Then
                 user.Email = Trim(n)
             Else
                 context.Session("warntip") = "请输入正确的邮箱名称"
                 context.Session("succeedtip") = ""
-                context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                context.Response.Redirect(Referrer("user_edit.aspx"), True)
             End If
         End If
 
@@ -84,7 +84,7 @@ Public Class User_Save
                 Else
                     context.Session("warntip") = "请输入正确的主页名称"
                     context.Session("succeedtip") = ""
-                    context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                    context.Response.Redirect(Referrer("user_edit.aspx"), True)
                 End If
             Else
                 user.HomePage = String.Empty
@@ -93,7 +93,7 @@ Public Class User_Save
             If n.Length > CInt(Container.Config("APPLICATION_URL_MAX").Value) Then
                 context.Session("warntip") = "主页名称太长"
                 context.Session("succeedtip") = ""
-                context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                context.Response.Redirect(Referrer("user_edit.aspx"), True)
             End If
         End If
 
@@ -104,20 +104,20 @@ Public Class User_Save
                 If String.Compare(n, Trim(context.Request.Form("repassword"))) <> 0 Then
                     context.Session("warntip") = "请确认密码"
                     context.Session("succeedtip") = ""
-                    context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                    context.Response.Redirect(Referrer("user_edit.aspx"), True)
                 End If
 
                 If n.Length < CInt(Container.Config("APPLICATION_PASSWORD_MIN").Value) Or n.Length > CInt(Container.Config("APPLICATION_PASSWORD_MAX").Value) Then
                     context.Session("warntip") = "密码太长或太短"
                     context.Session("succeedtip") = ""
-                    context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                    context.Response.Redirect(Referrer("user_edit.aspx"), True)
                 End If
                 If Functions.Current.CheckPassWord(n, "") = True Then
                     user.Password = Trim(n)
                 Else
                     context.Session("warntip") = "密码必须是限定的字符组合"
                     context.Session("succeedtip") = ""
-                    context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+                    context.Response.Redirect(Referrer("user_edit.aspx"), True)
                 End If
             End If
         End If
@@ -132,7 +132,7 @@ Public Class User_Save
         context.Session("succeedtip") = "帐号设置已更新"
 
         System_Terminate()
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("user_edit.aspx"), True)
 
     End Sub
 

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Net
 Imports System.Text
+Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Requests pages of the site with its own cookies, sending a browser's name, and the page it was last on as the
@@ -27,10 +28,13 @@ Public Class Browser
         Return Send(path, Nothing, Nothing)
     End Function
 
-    ''' <summary>Posts the form fields, given as "name=value&amp;..." with the values not yet encoded.</summary>
+    ''' <summary>
+    ''' Posts the form fields, given as "name=value&amp;..." with the values not yet encoded; an "&amp;" that
+    ''' no "name=" follows stays in its value.
+    ''' </summary>
     Public Function Post(ByVal path As String, ByVal fields As String) As Answer
         Dim encoded As New List(Of String)
-        For Each pair As String In fields.Split("&"c)
+        For Each pair As String In Regex.Split(fields, "&(?=\w+=)")
             Dim parts() As String = pair.Split(New Char() {"="c}, 2)
             encoded.Add(Uri.EscapeDataString(parts(0)) & "=" & Uri.EscapeDataString(parts(1)))
         Next

@@ -138,13 +138,16 @@ Public Class ContentAdminTests
         Assert.Contains("<div class=""succeedtip"">标签已添加</div>", Admin.Get(list).Body)
 
         Dim herbal = Regex.Match(Admin.Get(list).Body, "name=""id"" value=""(\d+)"" /><input name=""title"" value=""herbal"" /></td><td>1<").Groups(1).Value
-        Admin.Post("admin/tag_save.aspx", "id=" & herbal & "&title=tisane")
+        Dim floral = Regex.Match(Admin.Get(list).Body, "name=""id"" value=""(\d+)"" /><input name=""title"" value=""floral""").Groups(1).Value
+        ' Both rows are posted, as the list's form does; a name may hold a comma and an ampersand.
+        Admin.Post("admin/tag_save.aspx", "id=" & herbal & "&title=Tisane & Co, Ltd&id=" & floral & "&title=floral")
         Dim url = Link(Visitor.Get("").Body, "Herbal Cup")
-        Assert.Contains(">tisane</a>", Visitor.Get(url).Body)
+        Assert.Contains(">Tisane &amp; Co, Ltd</a>", Visitor.Get(url).Body)
+        Assert.Contains("value=""floral""", Admin.Get(list).Body)
 
         Admin.Get("admin/tag_del.aspx?id=" & herbal)
         Assert.Contains("<div class=""succeedtip"">标签已删除,受影响文章1篇</div>", Admin.Get(list).Body)
-        Assert.DoesNotContain("tisane", Visitor.Get(url).Body)
+        Assert.DoesNotContain("Tisane", Visitor.Get(url).Body)
     End Sub
 
     <Fact>

@@ -12,7 +12,9 @@ Public Class InstallTests
     <Fact>
     Public Sub InstallRefusesAShortAccountThenCreatesTheSiteOnce()
         Assert.Contains("用户帐号必须在4-20长度", Site.Refused.Body)
+        Assert.Contains("name='sitename' type='text' value='Tom&#39;s " & Site.SiteName & "'", Site.Refused.Body)
         Assert.Contains("系统数据库已建立", Site.Installed.Body)
+        Assert.Contains("<a href='" & Site.Url & "'>", Site.Installed.Body)
         Assert.True(File.Exists(Path.Combine(Site.Root, "App_Data", "dalvitix.db")))
         Assert.True(File.Exists(Path.Combine(Site.Root, "App_Data", "rewrite.config")))
 

@@ -164,6 +164,13 @@ Public Class PublicSiteTests
         Dim names As New XmlNamespaceManager(sitemap.NameTable)
         names.AddNamespace("s", "http://www.sitemaps.org/schemas/sitemap/0.9")
         Assert.NotNull(sitemap.SelectSingleNode("//s:url[s:loc='" & Site.Url & url & "']", names))
+
+        ' Feed dates are RFC 822 dates and sitemap dates W3C datetimes, whatever the server's culture.
+        For Each node As XmlNode In feed.SelectNodes("//pubDate").Cast(Of XmlNode).Concat(comments.SelectNodes("//pubDate").Cast(Of XmlNode))
+            Assert.InRange(Date.ParseExact(node.InnerText, "r", CultureInfo.InvariantCulture), Date.UtcNow.AddHours(-1), Date.UtcNow)
+        Next
+        Dim lastmod = sitemap.SelectSingleNode("//s:url[s:loc='" & Site.Url & url & "']/s:lastmod", names).InnerText
+        Assert.InRange(Date.ParseExact(lastmod, "yyyy-MM-dd'T'HH:mm:sszzz", CultureInfo.InvariantCulture), Date.Now.AddHours(-1), Date.Now)
     End Sub
 
     <Fact>

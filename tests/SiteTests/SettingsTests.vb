@@ -45,8 +45,14 @@ Public Class SettingsTests
             Assert.Contains("评论已进入审核,请勿重复提交.", Site.Comment(Visitor, url, "Gambler", "来玩casino吧").Body)
             Assert.Contains("来玩casino吧", Admin.Get("admin/comment_spam.aspx").Body)
             Assert.DoesNotContain("来玩casino吧", Visitor.Get(url).Body)
+
+            ' Holding comments without Chinese: one Chinese character, even the last, is enough.
+            Site.Settings(Admin, "site_spam.aspx", "site_comment_chinese=1")
+            Assert.Contains("评论已进入审核,请勿重复提交.", Site.Comment(Visitor, url, "Plain", "Only English here").Body)
+            Assert.Equal(302, Site.Comment(Visitor, url, "Brief", "Fine tea 好").Status)
+            Assert.Contains("Fine tea 好", Visitor.Get(url).Body)
         Finally
-            Site.Settings(Admin, "site_spam.aspx", "site_comment_close=0&site_comment_blackword=")
+            Site.Settings(Admin, "site_spam.aspx", "site_comment_close=0&site_comment_blackword=&site_comment_chinese=0")
         End Try
     End Sub
 

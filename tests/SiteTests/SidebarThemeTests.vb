@@ -74,9 +74,10 @@ Public Class SidebarThemeTests
     <Fact>
     Public Sub ThemeInfoAndFilesAreSaved()
         Dim edit = Admin.Get("admin/theme_edit.aspx?id=default").Body
-        Admin.Post("admin/theme_save.aspx", "id=default&name=Plain Leaf&publish=http://themes.example/leaf&intro=A plain theme&author=Keeper&authoremail=keeper@example.org&authorurl=&source=&sourceurl=&version=1.1&createtime=2026-12-01")
-        Assert.Contains("<a href=""http://themes.example/leaf"">Plain Leaf</a> (default) by Keeper", Admin.Get("admin/theme_list.aspx").Body)
-        Assert.Contains("<name>Plain Leaf</name>", File.ReadAllText(Path.Combine(Site.Root, "themes/default/theme.xml")))
+        Admin.Post("admin/theme_save.aspx", "id=default&name=Plain & Leaf&publish=http://themes.example/leaf&intro=A plain theme&author=Keeper&authoremail=keeper@example.org&authorurl=&source=&sourceurl=&version=1.1&createtime=2026-12-01")
+        Assert.Contains("<a href=""http://themes.example/leaf"">Plain &amp; Leaf</a> (default) by Keeper", Admin.Get("admin/theme_list.aspx").Body)
+        Assert.Contains("<name>Plain &amp; Leaf</name>", File.ReadAllText(Path.Combine(Site.Root, "themes/default/theme.xml")))
+        Assert.Contains("主题:<a href=""http://themes.example/leaf"" target=""_blank"">Plain &amp; Leaf</a>", Visitor.Get("").Body)
 
         Dim crc = Regex.Match(edit, "theme_editfile.aspx\?id=default&amp;file=%5cstyle%5cstyle.css&amp;crc=(\w+)'").Groups(1).Value
         Dim css = Visitor.Get("themes/default/style/style.css").Body
@@ -106,8 +107,22 @@ Public Class SidebarThemeTests
         Assert.Equal("主题上传成功", Tip("admin/theme_list.aspx"))
         Assert.True(File.Exists(Path.Combine(Site.Root, "themes/copper/template/index.html")))
         File.WriteAllText(Path.Combine(Site.Root, "themes/copper/template/mod_navbar.html"), "<div id=""copper-nav"">$list$</div>")
+        ' The sidebars shown are those of the theme asked for, not the current theme's one.
+        File.Copy(Path.Combine(Site.Root, "themes/copper/template/widget.html"), Path.Combine(Site.Root, "themes/copper/template/widget2.html"))
+        Assert.Contains("<h3>Sidebar 2</h3>", Admin.Get("admin/theme_widget.aspx?id=copper").Body)
         Assert.Contains("主题已存在,是否要覆盖?", Admin.Upload("admin/theme_upload.aspx", "dti", "default.dti", export).Body)
         Assert.Equal("/admin/theme_list.aspx", Admin.Get("admin/theme_upload.aspx?confirm=ok").Location)
+
+        ' A package without an id names no folder of its own: nothing is written, and the upload fails.
+        Dim noId As New MemoryStream
+        Using zip As New GZipStream(noId, CompressionMode.Compress)
+            Dim bytes = Encoding.UTF8.GetBytes(package.Replace("<id>default</id>", ""))
+            zip.Write(bytes, 0, bytes.Length)
+        End Using
+        Admin.Upload("admin/theme_upload.aspx", "dti", "noid.dti", noId.ToArray())
+        Admin.Get("admin/theme_upload.aspx?confirm=ok")
+        Assert.Equal("主题上传失败", Tip("admin/theme_list.aspx"))
+        Assert.False(Directory.Exists(Path.Combine(Site.Root, "themes/template")))
 
         Admin.Get("admin/theme_switch.aspx?id=copper")
         Try

@@ -15,7 +15,10 @@ Public Class Site
     ''' <summary>The checkout the site is built from, found by its start.sh.</summary>
     Public ReadOnly Repository As String = Path.GetDirectoryName(GetType(Site).Assembly.Location)
     Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "dalvitix-" & Guid.NewGuid.ToString("N"))
-    ''' <summary>What install.aspx answered to a form with a 3-character account, then to the good form.</summary>
+    ''' <summary>
+    ''' What install.aspx answered to a form with a 3-character account and an apostrophe in the site name, then to
+    ''' the good form, sent with no referrer as a browser that withholds it does.
+    ''' </summary>
     Public ReadOnly Refused, Installed As Browser.Answer
     Private ReadOnly Server As Process
 
@@ -38,8 +41,8 @@ Public Class Site
             If Server.HasExited OrElse Now > deadline Then Throw New Exception("The site did not start: " & File.ReadAllText(Root & ".log"))
             Threading.Thread.Sleep(1000)
         Loop
-        Refused = visitor.Post("install.aspx", "sitename=" & SiteName & "&username=adm&userpassword=" & Password)
-        Installed = visitor.Post("install.aspx", "sitename=" & SiteName & "&username=" & Account & "&userpassword=" & Password)
+        Refused = visitor.Post("install.aspx", "sitename=Tom's " & SiteName & "&username=adm&userpassword=" & Password)
+        Installed = New Browser(Me).Post("install.aspx", "sitename=" & SiteName & "&username=" & Account & "&userpassword=" & Password)
     End Sub
 
     ''' <summary>A TCP port on 127.0.0.1 that nothing listens on.</summary>

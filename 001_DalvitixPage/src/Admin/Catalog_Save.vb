@@ -21,12 +21,11 @@ Public Class Catalog_Save
 
         If Not IsNothing(context.Request.Form.GetValues("id")) Then
 
-            Dim ids As String = context.Request.Form("id")
-            Dim titles As String = context.Request.Form("title")
             Dim dd As New Dictionary(Of Integer, String)
-            Dim id() As String = ids.Split(",".ToCharArray)
+            ' Each posted field is read on its own, so a title holding a comma stays whole.
+            Dim id() As String = context.Request.Form.GetValues("id")
             ' The title array needs at least as many entries as the id array.
-            Dim title() As String = titles.Split(",".ToCharArray)
+            Dim title() As String = context.Request.Form.GetValues("title")
 
             For i As Integer = 0 To id.Length - 1
                 ' A repeated id makes Dictionary.Add throw, so at most one new (id 0) row is
@@ -48,7 +47,7 @@ Public Class Catalog_Save
                         Else
                             context.Session("warntip") = "分类已存在"
                             context.Session("succeedtip") = ""
-                            context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+                            context.Response.Redirect(Referrer("catalog_list.aspx"), True)
                         End If
                     End If
                 Else
@@ -60,7 +59,7 @@ Public Class Catalog_Save
                         If ca.ID <> v And String.Compare(ca.Name, dd(v)) = 0 Then
                             context.Session("warntip") = "分类名称重复"
                             context.Session("succeedtip") = ""
-                            context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+                            context.Response.Redirect(Referrer("catalog_list.aspx"), True)
                         End If
                     Next
 
@@ -83,7 +82,7 @@ Public Class Catalog_Save
 
         System_Terminate()
 
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("catalog_list.aspx"), True)
 
     End Sub
 

@@ -11,6 +11,7 @@ Public Class Catalog_Setdefault
         CheckLogin(True)
 
         Dim cat As Catalog = Container.Catalogs(CInt(context.Request.QueryString("id")))
+        If IsNothing(cat) Then ShowError("分类不存在")
 
         ' The default catalog is stored as its GUID in site config. Updating the site record
         ' persists the change.
@@ -20,7 +21,7 @@ Public Class Catalog_Setdefault
 
         System_Terminate()
 
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("catalog_list.aspx"), True)
 
     End Sub
 

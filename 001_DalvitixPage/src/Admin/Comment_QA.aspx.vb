@@ -57,28 +57,30 @@ Namespace Admin
 
             Using img As New System.Drawing.Bitmap(290, 190, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
                 Using graph As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(img)
+                Using large As New Drawing.Font("Arial", 70), small As New Drawing.Font("Arial", 14)
 
                     graph.SmoothingMode = Drawing.Drawing2D.SmoothingMode.AntiAlias
                     graph.Clear(Drawing.Color.White)
-                    graph.DrawString(question, New Drawing.Font("Arial", 70), Drawing.Brushes.Black, 0, 10)
-                    graph.DrawString("请选择正确的答案", New Drawing.Font("Arial", 14), Drawing.Brushes.Black, 10, 110)
+                    graph.DrawString(question, large, Drawing.Brushes.Black, 0, 10)
+                    graph.DrawString("请选择正确的答案", small, Drawing.Brushes.Black, 10, 110)
                     graph.DrawRectangle(Drawing.Pens.Black, 0, 150, 50, 30)
                     graph.DrawRectangle(Drawing.Pens.Black, 60, 150, 50, 30)
                     graph.DrawRectangle(Drawing.Pens.Black, 120, 150, 50, 30)
                     graph.DrawRectangle(Drawing.Pens.Black, 180, 150, 50, 30)
                     graph.DrawRectangle(Drawing.Pens.Black, 239, 150, 50, 30)
-                    graph.DrawString(useranswer.Item(0), New Drawing.Font("Arial", 14), Drawing.Brushes.Black, 14, 154)
-                    graph.DrawString(useranswer.Item(1), New Drawing.Font("Arial", 14), Drawing.Brushes.Black, 74, 154)
-                    graph.DrawString(useranswer.Item(2), New Drawing.Font("Arial", 14), Drawing.Brushes.Black, 134, 154)
-                    graph.DrawString(useranswer.Item(3), New Drawing.Font("Arial", 14), Drawing.Brushes.Black, 194, 154)
-                    graph.DrawString(useranswer.Item(4), New Drawing.Font("Arial", 14), Drawing.Brushes.Black, 254, 154)
+                    graph.DrawString(useranswer.Item(0), small, Drawing.Brushes.Black, 14, 154)
+                    graph.DrawString(useranswer.Item(1), small, Drawing.Brushes.Black, 74, 154)
+                    graph.DrawString(useranswer.Item(2), small, Drawing.Brushes.Black, 134, 154)
+                    graph.DrawString(useranswer.Item(3), small, Drawing.Brushes.Black, 194, 154)
+                    graph.DrawString(useranswer.Item(4), small, Drawing.Brushes.Black, 254, 154)
                     img.Save(context.Response.OutputStream, System.Drawing.Imaging.ImageFormat.Gif)
 
                 End Using
+                End Using
             End Using
-            context.Response.End()
-
+            ' Response.End ends the thread, so the storage is released before it.
             Call System_Terminate()
+            context.Response.End()
         End Sub
 
 

@@ -101,7 +101,7 @@ Namespace Admin
             End If
 
             comment.IP = context.Request.UserHostAddress
-            comment.Agent = context.Request.UserAgent
+            comment.Agent = If(context.Request.UserAgent, String.Empty)
             If comment.Agent.Length > 0 Then
                 comment.Agent = Left(comment.Agent, 200)
             End If
@@ -126,7 +126,7 @@ Namespace Admin
                 Next
                 '屏蔽所有没有汉字的评论
                 If Container.Config("SITE_COMMENT_CHINESE").Value Then
-                    If Not System.Text.RegularExpressions.Regex.IsMatch(context.Request.Form("comment"), "[\u3021-\u9fa5].") Then
+                    If Not System.Text.RegularExpressions.Regex.IsMatch(context.Request.Form("comment"), "[\u3021-\u9fa5]") Then
                         comment.IsSpam = True
                         Call SaveComments(comment)
                         Call ShowError("评论已进入审核,请勿重复提交.")
@@ -156,7 +156,7 @@ Namespace Admin
             Call SaveModules(BuildModules(New Guid() {Container.Modules("comments").GUID, Container.Modules("statistics").GUID}))
 
             Call System_Terminate()
-            context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+            context.Response.Redirect(Referrer(Blog("url")), True)
         End Sub
 
     End Class

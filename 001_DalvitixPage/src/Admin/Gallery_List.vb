@@ -96,7 +96,7 @@ Public Class Gallery_Setdefault
 
         System_Terminate()
         ' The editor is sent back to the page the request came from.
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("gallery_list.aspx"), True)
     End Sub
 End Class
 
@@ -138,8 +138,8 @@ Public Class Gallery_Sort
                 _upload.Add("intro", Dalvitix.Common.Functions.Current.XmlEncode(_uploadinfo.Intro))
                 _upload.Add("name", Dalvitix.Common.Functions.Current.XmlEncode(_uploadinfo.Name))
                 _upload.Add("author", Dalvitix.Common.Functions.Current.XmlEncode(Container.Users(_uploadinfo.UserGUID).Name))
-                _upload.Add("editurl", Blog("adminurl") & "article_edit.aspx?id=" & _uploadinfo.ID.ToString())
-                _upload.Add("delurl", Blog("adminurl") & "article_del.aspx?id=" & _uploadinfo.ID.ToString())
+                _upload.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" & _uploadinfo.ID.ToString())
+                _upload.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" & _uploadinfo.ID.ToString())
                 _upload.Add("date", Dalvitix.Common.Functions.Current.XmlEncode(_uploadinfo.CreateTime.ToString("d")))
                 _galleryuploads.Add(_upload)
                 _odd = Not _odd
@@ -212,8 +212,8 @@ Public Class Gallery_View
                 _upload.Add("intro", Dalvitix.Common.Functions.Current.XmlEncode(_uploadinfo.Intro))
                 _upload.Add("name", Dalvitix.Common.Functions.Current.XmlEncode(_uploadinfo.Name))
                 _upload.Add("author", Dalvitix.Common.Functions.Current.XmlEncode(Container.Users(_uploadinfo.UserGUID).Name))
-                _upload.Add("editurl", Blog("adminurl") & "article_edit.aspx?id=" & _uploadinfo.ID.ToString())
-                _upload.Add("delurl", Blog("adminurl") & "article_del.aspx?id=" & _uploadinfo.ID.ToString())
+                _upload.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" & _uploadinfo.ID.ToString())
+                _upload.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" & _uploadinfo.ID.ToString())
                 _upload.Add("date", Dalvitix.Common.Functions.Current.XmlEncode(_uploadinfo.CreateTime.ToString("d")))
                 _galleryuploads.Add(_upload)
                 _odd = Not _odd
@@ -444,7 +444,7 @@ Public Class Gallery_Save
 
         System_Terminate()
         ' Redirect with True ends the response, so System_Terminate has to run first.
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("gallery_list.aspx"), True)
     End Sub
 End Class
 

@@ -11,13 +11,11 @@ Namespace Admin
 			context.Session("succeedtip") = "标签已修改"
 
 			If IsNothing(context.Request.Form.GetValues("id")) = False Then
-				Dim objectID As String = context.Request.Form("id")
-				Dim objectTitle As String = context.Request.Form("title")
 				Dim objectNewName As New Dictionary(Of Integer, String)
 
 				'构建需要重命名的标签列表
-				Dim ids() As String = objectID.Split(Char.Parse(","))
-				Dim names() As String = objectTitle.Split(Char.Parse(","))
+				Dim ids() As String = context.Request.Form.GetValues("id")
+				Dim names() As String = context.Request.Form.GetValues("title")
 				For i As Integer = 0 To ids.Length - 1
 					Dim name As String = Trim(names(i))
 					objectNewName.Add(CInt(ids(i)), name)
@@ -34,7 +32,7 @@ Namespace Admin
 							Else
 								context.Session("warntip") = "标签已存在"
 								context.Session("succeedtip") = ""
-								context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+								context.Response.Redirect(Referrer("tag_list.aspx"), True)
 							End If
 						End If
 					Else
@@ -44,7 +42,7 @@ Namespace Admin
 							If t.ID <> id And String.Compare(t.Name, objectNewName(id)) = 0 Then
 								context.Session("warntip") = "标签名称重复"
 								context.Session("succeedtip") = ""
-								context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+								context.Response.Redirect(Referrer("tag_list.aspx"), True)
 							End If
 						Next
 						'更新内存中的标签列表
@@ -63,7 +61,7 @@ Namespace Admin
 			SaveModules(BuildModules(New Guid() {Container.Modules("hottags").GUID}))
 
 			System_Terminate()
-			context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+			context.Response.Redirect(Referrer("tag_list.aspx"), True)
 		End Sub
 
 	End Class

@@ -65,7 +65,7 @@ Namespace Admin
 
 					Install.Add("error", "<b>Dutory程序已安装成功!</b></p>")
 					Install("error") &= "<div class='tip'><div class='succeedtip'>系统数据库已建立</div></div>"
-					Install("error") &= "<p><a href='" & context.Request.UrlReferrer.ToString.ToLower.Replace("install.aspx", "") & "'>回到首页,开始使用Dutory.</a></p>"
+					Install("error") &= "<p><a href='" & Referrer(context.Request.Url.ToString).ToLower.Replace("install.aspx", "") & "'>回到首页,开始使用Dutory.</a></p>"
 
 
 					'初始化容器
@@ -102,11 +102,11 @@ Namespace Admin
 			End If
 
 			Install("error") &= "<p>网站名称:<br/>"
-			Install("error") &= "<input class='input' name='sitename' type='text' value='" & sitename & "' style='width:320px;' />"
+			Install("error") &= "<input class='input' name='sitename' type='text' value='" & HttpUtility.HtmlEncode(sitename) & "' style='width:320px;' />"
 			Install("error") &= "</p>"
 
 			Install("error") &= "<p>用户帐号:<span class='note'>(4-20位的字母或数字或'.'的组合)</span><br/>"
-			Install("error") &= "<input class='input'  name='username' type='text' value='" & blogaccount & "' style='width:320px;' />"
+			Install("error") &= "<input class='input'  name='username' type='text' value='" & HttpUtility.HtmlEncode(blogaccount) & "' style='width:320px;' />"
 			Install("error") &= "</p>"
 
 			Install("error") &= "<p>密码:<span class='note'>(6-20位的字母或数字的组合,不区分大小写)</span><br/>"

@@ -31,23 +31,6 @@ Public Class Site_Save
         If Not IsNothing(context.Request.Form.GetValues("site_blog_comment_count")) Then site.SetConfig("SITE_BLOG_COMMENT_COUNT", CInt(Trim(context.Request.Form("site_blog_comment_count"))).ToString())
         If Not IsNothing(context.Request.Form.GetValues("site_rss_list_count")) Then site.SetConfig("SITE_RSS_LIST_COUNT", CInt(Trim(context.Request.Form("site_rss_list_count"))).ToString())
         If Not IsNothing(context.Request.Form.GetValues("site_msg_count")) Then site.SetConfig("SITE_MSG_COUNT", CInt(Trim(context.Request.Form("site_msg_count"))).ToString())
-        If Not IsNothing(context.Request.Form.GetValues("site_upload_directory")) Then
-            ' Surrounding slashes are removed and backslashes become forward slashes, so "
-            ' /files\img/ " becomes "files/img".
-            Dim path As String = Trim(context.Request.Form("site_upload_directory")).Trim(New Char() {"/"c, "\"c})
-            If Not String.IsNullOrEmpty(path) Then
-                path = Replace(path, "\", "/")
-                ' The comparison ignores case. Only a real change creates the new folder and moves
-                ' the old folder's contents into it, overwriting files of the same name.
-                If String.Compare(path.ToLower(), Me.Container.Config("SITE_UPLOAD_DIRECTORY").Value.ToLower()) <> 0 Then
-                    My.Computer.FileSystem.CreateDirectory(Me.Container.MapPath("~/" & path))
-                    My.Computer.FileSystem.MoveDirectory(Me.Container.MapPath("~/" & Me.Container.Config("SITE_UPLOAD_DIRECTORY").Value), Me.Container.MapPath("~/" & path), True)
-                End If
-
-                ' The stored directory is always lowercase.
-                site.SetConfig("SITE_UPLOAD_DIRECTORY", String.Copy(path.ToLower()))
-            End If
-        End If
         If Not IsNothing(context.Request.Form.GetValues("site_thumbnail_size")) Then site.SetConfig("SITE_THUMBNAIL_SIZE", CInt(Trim(context.Request.Form("site_thumbnail_size"))).ToString())
         If Not IsNothing(context.Request.Form.GetValues("site_thumbnail_count_in_row")) Then
             Dim count As Integer = CInt(Trim(context.Request.Form("site_thumbnail_count_in_row")))
@@ -95,6 +78,26 @@ Public Class Site_Save
             End If
         End If
 
+        ' The upload folder moves only after every other field has been read, so a bad value
+        ' elsewhere stops the save before any file moves.
+        If Not IsNothing(context.Request.Form.GetValues("site_upload_directory")) Then
+            ' Surrounding slashes are removed and backslashes become forward slashes, so "
+            ' /files\img/ " becomes "files/img".
+            Dim path As String = Trim(context.Request.Form("site_upload_directory")).Trim(New Char() {"/"c, "\"c})
+            If Not String.IsNullOrEmpty(path) Then
+                path = Replace(path, "\", "/")
+                ' The comparison ignores case. Only a real change creates the new folder and moves
+                ' the old folder's contents into it, overwriting files of the same name.
+                If String.Compare(path.ToLower(), Me.Container.Config("SITE_UPLOAD_DIRECTORY").Value.ToLower()) <> 0 Then
+                    My.Computer.FileSystem.CreateDirectory(Me.Container.MapPath("~/" & path))
+                    My.Computer.FileSystem.MoveDirectory(Me.Container.MapPath("~/" & Me.Container.Config("SITE_UPLOAD_DIRECTORY").Value), Me.Container.MapPath("~/" & path), True)
+                End If
+
+                ' The stored directory is always lowercase.
+                site.SetConfig("SITE_UPLOAD_DIRECTORY", String.Copy(path.ToLower()))
+            End If
+        End If
+
         ' Each site setting is copied into the container config, so the rebuilt modules below see
         ' the new values in this request.
         For Each key As String In site.Config.Keys
@@ -112,7 +115,7 @@ Public Class Site_Save
         Call Me.SaveModules(Me.BuildModules())
         Call Me.System_Terminate()
 
-        context.Response.Redirect(context.Request.UrlReferrer.ToString(), True)
+        context.Response.Redirect(Referrer("site_setting.aspx"), True)
 
     End Sub
 

@@ -38,7 +38,7 @@ Public Class Theme_List
         For Each _theme As Theme In temp.Values
             Dim _now As Dictionary(Of String, Object)
             _now = New Dictionary(Of String, Object)
-            _now.Add("url", _theme.Url)
+            _now.Add("url", _theme.Url.XmlEncode)
             _now.Add("name", _theme.Name.XmlEncode)
             _now.Add("id", _theme.SlugName)
             _now.Add("intro", _theme.Intro)

@@ -12,9 +12,10 @@ Public Class Theme_Upload
 
         Dim _theme As Theme = New Theme(Container)
         Dim _themeTmp As Theme = New Theme(Container)
+        Dim _installed As Boolean = False
         If IsNothing(context.Request.QueryString("confirm")) = False Then
 
-            _theme.Load(context.Session("dti"), True)
+            _installed = _theme.Load(context.Session("dti"), True)
             context.Session.Remove("dti")
 
         Else
@@ -34,13 +35,17 @@ Public Class Theme_Upload
                         Me.ShowError("主题已存在,是否要覆盖?<p><a href=""?confirm=ok"">我知道了</a></p>")
                     End If
                 Else
-                    _theme.Load(context.Request.Files.Item("dti").InputStream, True)
+                    _installed = _theme.Load(context.Request.Files.Item("dti").InputStream, True)
                 End If
             End If
         End If
 
 
-        context.Session("succeedtip") = "主题上传成功"
+        If _installed Then
+            context.Session("succeedtip") = "主题上传成功"
+        Else
+            context.Session("warntip") = "主题上传失败"
+        End If
         Me.System_Terminate()
         context.Response.Redirect("theme_list.aspx", True)
     End Sub

@@ -28,17 +28,18 @@ Public Class Theme_Widget
         Dim now As New Dictionary(Of String, Object)
 
         _theme.Load(My.Computer.FileSystem.GetDirectoryInfo(Container.MapPath("~\themes\") & context.Request.QueryString("id")))
+        _theme.GetTemplates()
         If String.IsNullOrEmpty(_theme.Version) = True Then _theme.Version = "1.0"
         Dim widget1 As Boolean = False
         Dim widget2 As Boolean = False
         Dim widget3 As Boolean = False
         Dim widget4 As Boolean = False
         Dim widget5 As Boolean = False
-        If Container.Theme.WidgetsCount > 0 Then widget1 = True
-        If Container.Theme.WidgetsCount > 1 Then widget2 = True
-        If Container.Theme.WidgetsCount > 2 Then widget3 = True
-        If Container.Theme.WidgetsCount > 3 Then widget4 = True
-        If Container.Theme.WidgetsCount > 4 Then widget5 = True
+        If _theme.WidgetsCount > 0 Then widget1 = True
+        If _theme.WidgetsCount > 1 Then widget2 = True
+        If _theme.WidgetsCount > 2 Then widget3 = True
+        If _theme.WidgetsCount > 3 Then widget4 = True
+        If _theme.WidgetsCount > 4 Then widget5 = True
 
         tpl.SetAttribute("widget1", widget1)
         tpl.SetAttribute("widget2", widget2)

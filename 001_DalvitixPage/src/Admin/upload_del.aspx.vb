@@ -19,6 +19,8 @@ Public Class Upload_Del
                 uploads.Add(Container.GetUploadList.Load(one))
             Next
         End If
+        ' Ids that no longer load, as after a second click, are skipped.
+        uploads.RemoveAll(Function(one) IsNothing(one))
 
         Dim _posts As New Dictionary(Of Guid, Post)
 
@@ -43,7 +45,7 @@ Public Class Upload_Del
         context.Session("succeedtip") = "附件删除成功" & CStr(IIf(images.Count > 0, ",受影响相册" & _galleries.Count.ToString & "篇", ""))
         Me.SaveModules(Me.BuildModules(Container.Modules("statistics").GUID))
         Me.System_Terminate()
-        context.Response.Redirect(context.Request.UrlReferrer.ToString, True)
+        context.Response.Redirect(Referrer("upload_list.aspx"), True)
     End Sub
 
 End Class

@@ -128,8 +128,8 @@ Public Class Upload_Form
                         now.Add("intro", tmpUpload.Intro.XmlEncode)
                         now.Add("name", tmpUpload.Name.XmlEncode)
                         now.Add("author", Container.Users(tmpUpload.UserGUID).Name.XmlEncode)
-                        now.Add("editurl", Blog("adminurl") & "article_edit.aspx?id=" & tmpUpload.ID.ToString)
-                        now.Add("delurl", Blog("adminurl") & "article_del.aspx?id=" & tmpUpload.ID.ToString)
+                        now.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" & tmpUpload.ID.ToString)
+                        now.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" & tmpUpload.ID.ToString)
                         now.Add("date", tmpUpload.CreateTime.ToString("d").XmlEncode)
                         uploads.Add(now)
                         odd = Not odd

@@ -418,7 +418,7 @@ Public Class Comment2post
         ' True) end the request and nothing after them runs.
         System_Terminate()
 
-        Dim userAgent As String = context.Request.ServerVariables("HTTP_USER_AGENT")
+        Dim userAgent As String = If(context.Request.ServerVariables("HTTP_USER_AGENT"), String.Empty)
 
         Dim robotList As List(Of String) = New List(Of String)
         robotList.Add("Yahoo! Slurp")

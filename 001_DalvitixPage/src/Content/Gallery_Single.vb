@@ -66,7 +66,7 @@ Namespace Content
                     hsup.Add("intro", Functions.Current.XmlEncode(img.Intro))
                     hsup.Add("name", Functions.Current.XmlEncode(img.Name))
                     hsup.Add("author", Functions.Current.XmlEncode(Container.Users(img.UserGUID).Name))
-                    hsup.Add("editurl", Blog("adminurl") & "upload_edit.aspx?id=" & img.ID.ToString)
+                    hsup.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" & img.ID.ToString)
                     hsup.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" & img.ID.ToString)
                     hsup.Add("date", Functions.Current.XmlEncode(img.CreateTime.ToString("d")))
                     uphs.Add(hsup)

@@ -25,7 +25,7 @@ Namespace Rss
             channel.generator = Blog("product")
             channel.link = Blog("url")
             ' Uses the current culture's default date format, as do the item dates.
-            channel.pubDate = Date.Now.ToString
+            channel.pubDate = Date.Now.ToUniversalTime.ToString("r")
             rss.AddChannel(channel)
 
             Dim list As CommentList = Container.GetCommentList
@@ -42,7 +42,7 @@ Namespace Rss
                 Dim item As New Dalvitix.Common.Rss.Item
                 item.title = "Comment by " & comment.Name
                 item.link = comment.Url
-                item.pubDate = comment.CreateTime.ToString
+                item.pubDate = comment.CreateTime.ToUniversalTime.ToString("r")
                 item.description = comment.Content
                 item.guid = comment.Url
                 rss.AddItem(item)

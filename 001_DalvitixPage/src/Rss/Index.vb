@@ -23,7 +23,7 @@ Namespace Rss
             channel.description = Blog("intro")
             channel.generator = Blog("product")
             channel.link = Blog("url")
-            channel.pubDate = Date.Now.ToString
+            channel.pubDate = Date.Now.ToUniversalTime.ToString("r")
             rss.AddChannel(channel)
 
             Dim list As ArticleList = Container.GetArticleList
@@ -43,8 +43,8 @@ Namespace Rss
                 Dim item As New Dalvitix.Common.Rss.Item
                 item.title = article.Name
                 item.link = article.Url
-                ' Item dates use the modification time, not the creation time.
-                item.pubDate = article.ModifiTime.ToString
+                ' Item dates use the modification time, not the creation time, in RFC 822 form.
+                item.pubDate = article.ModifiTime.ToUniversalTime.ToString("r")
                 item.description = article.Content
                 item.guid = article.Url
                 ' Each empty field falls back to the other, so an item is left blank only when

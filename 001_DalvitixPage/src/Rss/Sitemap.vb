@@ -16,8 +16,8 @@ Public Class Sitemap
             Dim mapItem As Dalvitix.Common.Sitemap.Item = New Dalvitix.Common.Sitemap.Item()
             mapItem.loc = item.Url
             ' Creation time serves as lastmod, so later edits to an article never change its
-            ' sitemap date.
-            mapItem.lastmod = item.CreateTime.ToString()
+            ' sitemap date. It is written in the W3C datetime form.
+            mapItem.lastmod = item.CreateTime.ToString("yyyy-MM-ddTHH:mm:sszzz", Globalization.CultureInfo.InvariantCulture)
             map.AddItem(mapItem)
         Next item
 

@@ -96,14 +96,18 @@ Public Class SidebarThemeTests
             package = unzip.ReadToEnd()
         End Using
         Assert.Contains("<id>default</id>", package)
-        Dim copy As New MemoryStream
-        Using zip As New GZipStream(copy, CompressionMode.Compress)
-            Dim bytes = Encoding.UTF8.GetBytes(package.Replace("<id>default</id>", "<id>copper</id>"))
-            zip.Write(bytes, 0, bytes.Length)
-        End Using
+        ' The exported package with its id element replaced, compressed as a package is.
+        Dim withId = Function(id As String) As Byte()
+                         Dim packed As New MemoryStream
+                         Using zip As New GZipStream(packed, CompressionMode.Compress)
+                             Dim bytes = Encoding.UTF8.GetBytes(package.Replace("<id>default</id>", id))
+                             zip.Write(bytes, 0, bytes.Length)
+                         End Using
+                         Return packed.ToArray()
+                     End Function
 
         Admin.Get("admin/theme_list.aspx")
-        Admin.Upload("admin/theme_upload.aspx", "dti", "copper.dti", copy.ToArray())
+        Admin.Upload("admin/theme_upload.aspx", "dti", "copper.dti", withId("<id>copper</id>"))
         Assert.Equal("主题上传成功", Tip("admin/theme_list.aspx"))
         Assert.True(File.Exists(Path.Combine(Site.Root, "themes/copper/template/index.html")))
         File.WriteAllText(Path.Combine(Site.Root, "themes/copper/template/mod_navbar.html"), "<div id=""copper-nav"">$list$</div>")
@@ -114,12 +118,7 @@ Public Class SidebarThemeTests
         Assert.Equal("/admin/theme_list.aspx", Admin.Get("admin/theme_upload.aspx?confirm=ok").Location)
 
         ' A package without an id names no folder of its own: nothing is written, and the upload fails.
-        Dim noId As New MemoryStream
-        Using zip As New GZipStream(noId, CompressionMode.Compress)
-            Dim bytes = Encoding.UTF8.GetBytes(package.Replace("<id>default</id>", ""))
-            zip.Write(bytes, 0, bytes.Length)
-        End Using
-        Admin.Upload("admin/theme_upload.aspx", "dti", "noid.dti", noId.ToArray())
+        Admin.Upload("admin/theme_upload.aspx", "dti", "noid.dti", withId(""))
         Admin.Get("admin/theme_upload.aspx?confirm=ok")
         Assert.Equal("主题上传失败", Tip("admin/theme_list.aspx"))
         Assert.False(Directory.Exists(Path.Combine(Site.Root, "themes/template")))

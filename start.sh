@@ -12,9 +12,9 @@ state="$root.nginx"
 # The site's own files; what the site has changed since an earlier start stays.
 mkdir -p "$root/bin" "$root/App_Data" "$root/upload" "$root/common/javascript" "$root/common/style" "$state"
 cp -rn web/. "$root/"
-for part in 001_DalvitixPage 004_DalvitixCoreSQLite 005_DalvitixPortal; do
-  dotnet build "$part"/src/*.vbproj -nologo -v q -clp:ErrorsOnly
-  cp "$part"/src/bin/Debug/net48/*.dll "$root/bin/"
+for part in Dalvitix.Page 004_DalvitixCoreSQLite/src Dalvitix.Portal; do
+  dotnet build "$part"/*.vbproj -nologo -v q -clp:ErrorsOnly
+  cp "$part"/bin/Debug/net48/*.dll "$root/bin/"
 done
 npm install --no-audit --no-fund --silent
 cp node_modules/jquery/dist/jquery.js stubs/thickbox/thickbox.js "$root/common/javascript/"

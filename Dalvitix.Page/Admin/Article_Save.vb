@@ -119,7 +119,7 @@ Namespace Admin
             Me.SaveTag(Me.CountTags(_tagList))
             Me.SaveModules(Me.BuildModules(Container.Modules("previous").GUID, Container.Modules("catalogs").GUID, Container.Modules("archives").GUID, Container.Modules("calendar").GUID, Container.Modules("hottags").GUID, Container.Modules("comments").GUID, Container.Modules("statistics").GUID))
             '显示成功提示
-            If (_post.Status = PostStatus.Normal) Then
+            If (_post.Status = PostStatus.[Public]) Then
                 context.Session.Item("succeedtip") = "文章发布成功"
             Else
                 context.Session.Item("succeedtip") = "文章保存成功"

@@ -33,7 +33,7 @@ Namespace Admin
         Public AdminSTG As New Antlr.StringTemplate.StringTemplateGroup("admin")
 #End Region
 
-#Region ".ITau interface"
+#Region "Page lifecycle overrides"
 
         ''' <summary>
         ''' The base templates load first, then each admin template is defined under its own name
@@ -170,7 +170,7 @@ Namespace Admin
             '//次要菜单
 
             'Main菜单
-            Dim Sublink1 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim mainSubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
             Dim dashboard As Dalvitix.Core.Link = Container.NewLink
             dashboard.Href = Blog("adminurl") & "dashboard.aspx"
@@ -184,206 +184,206 @@ Namespace Admin
             newpage.Href = Blog("adminurl") & "page_edit.aspx"
             newpage.Name = "新建页面"
 
-            Dim upsomefile As Dalvitix.Core.Link = Container.NewLink
-            upsomefile.Href = Blog("adminurl") & "upload_list.aspx"
-            upsomefile.Name = "上传附件"
-            Sublink1.Add("main_dashboard", dashboard)
-            Sublink1.Add("main_newarticle", newarticle)
-            Sublink1.Add("main_newpage", newpage)
+            Dim uploadlist As Dalvitix.Core.Link = Container.NewLink
+            uploadlist.Href = Blog("adminurl") & "upload_list.aspx"
+            uploadlist.Name = "上传附件"
+            mainSubLinks.Add("main_dashboard", dashboard)
+            mainSubLinks.Add("main_newarticle", newarticle)
+            mainSubLinks.Add("main_newpage", newpage)
 
             Dim gallery_view As Dalvitix.Core.Link = Container.NewLink
             gallery_view.Href = Blog("adminurl") & "gallery_view.aspx"
             gallery_view.Name = "查看所有图片"
 
-            Sublink1.Add("main_upload_list", upsomefile)
-            Sublink1.Add("main_gallery_view", gallery_view)
+            mainSubLinks.Add("main_upload_list", uploadlist)
+            mainSubLinks.Add("main_gallery_view", gallery_view)
             ' Each SubMenuLink key must match a MenuLink key, because LoadMenu looks up
             ' SubMenuLink(Menu).
-            SubMenuLink.Add("main", Sublink1)
+            SubMenuLink.Add("main", mainSubLinks)
 
 
             '内容管理
-            Dim Sublink2 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim contentSubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
             Dim articlelist As Dalvitix.Core.Link = Container.NewLink
             articlelist.Href = Blog("adminurl") & "article_list.aspx"
             articlelist.Name = "文章列表"
-            Sublink2.Add("content_article_list", articlelist)
+            contentSubLinks.Add("content_article_list", articlelist)
 
             Dim newarticle2 As Dalvitix.Core.Link = Container.NewLink
             newarticle2.Href = Blog("adminurl") & "article_edit.aspx"
             newarticle2.Name = "新建文章"
-            Sublink2.Add("content_article_edit", newarticle2)
+            contentSubLinks.Add("content_article_edit", newarticle2)
 
             Dim pagelist As Dalvitix.Core.Link = Container.NewLink
             pagelist.Href = Blog("adminurl") & "page_list.aspx"
             pagelist.Name = "页面列表"
-            Sublink2.Add("content_page_list", pagelist)
+            contentSubLinks.Add("content_page_list", pagelist)
 
             Dim newpage2 As Dalvitix.Core.Link = Container.NewLink
             newpage2.Href = Blog("adminurl") & "page_edit.aspx"
             newpage2.Name = "新建页面"
-            Sublink2.Add("content_page_edit", newpage2)
+            contentSubLinks.Add("content_page_edit", newpage2)
 
             Dim catalogs As Dalvitix.Core.Link = Container.NewLink
             catalogs.Href = Blog("adminurl") & "catalog_list.aspx"
             catalogs.Name = "分类管理"
-            Sublink2.Add("content_catalog_list", catalogs)
+            contentSubLinks.Add("content_catalog_list", catalogs)
 
             Dim tags As Dalvitix.Core.Link = Container.NewLink
             tags.Href = Blog("adminurl") & "tag_list.aspx"
             tags.Name = "标签管理"
-            Sublink2.Add("content_tag_list", tags)
+            contentSubLinks.Add("content_tag_list", tags)
 
             Dim uploadfile As Dalvitix.Core.Link = Container.NewLink
             uploadfile.Href = Blog("adminurl") & "upload_list.aspx"
             uploadfile.Name = "附件管理"
-            Sublink2.Add("content_upload_list", uploadfile)
+            contentSubLinks.Add("content_upload_list", uploadfile)
 
-            SubMenuLink.Add("content", Sublink2)
+            SubMenuLink.Add("content", contentSubLinks)
 
             'gallery_list.aspx
-            Dim Sublink8 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim gallerySubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
             Dim gallery_list As Dalvitix.Core.Link = Container.NewLink
             gallery_list.Href = Blog("adminurl") & "gallery_list.aspx"
             gallery_list.Name = "相册管理"
-            Sublink8.Add("gallery_list", gallery_list)
+            gallerySubLinks.Add("gallery_list", gallery_list)
 
             Dim gallery_view2 As Dalvitix.Core.Link = Container.NewLink
             gallery_view2.Href = Blog("adminurl") & "gallery_view.aspx"
             gallery_view2.Name = "查看所有图片"
-            Sublink8.Add("gallery_view", gallery_view2)
+            gallerySubLinks.Add("gallery_view", gallery_view2)
 
             Dim gallery_sort As Dalvitix.Core.Link = Container.NewLink
             gallery_sort.Href = Blog("adminurl") & "gallery_sort.aspx"
             gallery_sort.Name = "查看未归类图片"
-            Sublink8.Add("gallery_sort", gallery_sort)
+            gallerySubLinks.Add("gallery_sort", gallery_sort)
 
-            SubMenuLink.Add("gallery", Sublink8)
+            SubMenuLink.Add("gallery", gallerySubLinks)
 
             '评论管理
-            Dim Sublink3 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim commentSubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
             Dim commentlist As Dalvitix.Core.Link = Container.NewLink
             commentlist.Href = Blog("adminurl") & "comment_list.aspx"
             commentlist.Name = "评论管理"
-            Sublink3.Add("comment_list", commentlist)
+            commentSubLinks.Add("comment_list", commentlist)
 
             Dim commentaudit As Dalvitix.Core.Link = Container.NewLink
             commentaudit.Href = Blog("adminurl") & "comment_spam.aspx"
             commentaudit.Name = "评论审核"
-            Sublink3.Add("comment_spam", commentaudit)
+            commentSubLinks.Add("comment_spam", commentaudit)
 
             Dim antispam As Dalvitix.Core.Link = Container.NewLink
             antispam.Href = Blog("adminurl") & "site_spam.aspx"
             antispam.Name = "防Spam设置"
-            Sublink3.Add("comment_antispam", antispam)
+            commentSubLinks.Add("comment_antispam", antispam)
 
-            SubMenuLink.Add("comment", Sublink3)
+            SubMenuLink.Add("comment", commentSubLinks)
 
 
             'theme_list.aspx
-            Dim Sublink5 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim themeSubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
-            Dim thems As Dalvitix.Core.Link = Container.NewLink
-            thems.Href = Blog("adminurl") & "theme_list.aspx"
-            thems.Name = "主题管理"
-            Sublink5.Add("theme_list", thems)
+            Dim themelist As Dalvitix.Core.Link = Container.NewLink
+            themelist.Href = Blog("adminurl") & "theme_list.aspx"
+            themelist.Name = "主题管理"
+            themeSubLinks.Add("theme_list", themelist)
 
             Dim nowtheme As Dalvitix.Core.Link = Container.NewLink
             ' The theme name is URL-encoded twice. After ASP.NET decodes the query string once,
             ' the target page still receives it encoded once.
             nowtheme.Href = Blog("adminurl") & "theme_edit.aspx?id=" & Context.Server.UrlEncode(Context.Server.UrlEncode(Container.Config("SITE_THEME").Value))
             nowtheme.Name = "编辑当前主题"
-            Sublink5.Add("theme_edit", nowtheme)
+            themeSubLinks.Add("theme_edit", nowtheme)
 
             Dim nowwidget As Dalvitix.Core.Link = Container.NewLink
             nowwidget.Href = Blog("adminurl") & "theme_widget.aspx?id=" & Context.Server.UrlEncode(Context.Server.UrlEncode(Container.Config("SITE_THEME").Value))
             nowwidget.Name = "配置当前主题侧栏"
-            Sublink5.Add("theme_widget", nowwidget)
+            themeSubLinks.Add("theme_widget", nowwidget)
 
             Dim nowexport As Dalvitix.Core.Link = Container.NewLink
             nowexport.Href = Blog("adminurl") & "theme_export.aspx?id=" & Context.Server.UrlEncode(Context.Server.UrlEncode(Container.Config("SITE_THEME").Value))
             nowexport.Name = "导出当前主题"
             nowexport.Target = "_blank"
-            Sublink5.Add("theme_export", nowexport)
+            themeSubLinks.Add("theme_export", nowexport)
 
-            SubMenuLink.Add("theme", Sublink5)
+            SubMenuLink.Add("theme", themeSubLinks)
 
             '模块管理
-            Dim Sublink4 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim moduleSubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
             Dim modulelist As Dalvitix.Core.Link = Container.NewLink
             modulelist.Href = Blog("adminurl") & "module_list.aspx"
             modulelist.Name = "模块列表"
-            Sublink4.Add("module_list", modulelist)
+            moduleSubLinks.Add("module_list", modulelist)
 
             Dim module_navbar As Dalvitix.Core.Link = Container.NewLink
             module_navbar.Href = Blog("adminurl") & "module_edit.aspx?id=1"
             ' Menu labels come from Container.Modules by IdName. The id in each link is fixed text
             ' and must refer to the same module.
             module_navbar.Name = Container.Modules("navbar").Name
-            Sublink4.Add("module_navbar", module_navbar)
+            moduleSubLinks.Add("module_navbar", module_navbar)
 
             Dim module_bulletin As Dalvitix.Core.Link = Container.NewLink
             module_bulletin.Href = Blog("adminurl") & "module_edit.aspx?id=2"
             module_bulletin.Name = Container.Modules("bulletin").Name
-            Sublink4.Add("module_bulletin", module_bulletin)
+            moduleSubLinks.Add("module_bulletin", module_bulletin)
 
             Dim module_aboutme As Dalvitix.Core.Link = Container.NewLink
             module_aboutme.Href = Blog("adminurl") & "module_edit.aspx?id=3"
             module_aboutme.Name = Container.Modules("aboutme").Name
-            Sublink4.Add("module_aboutme", module_aboutme)
+            moduleSubLinks.Add("module_aboutme", module_aboutme)
 
-            Dim module_friendlink As Dalvitix.Core.Link = Container.NewLink
-            module_friendlink.Href = Blog("adminurl") & "module_edit.aspx?id=11"
-            module_friendlink.Name = Container.Modules("blogroll").Name
-            Sublink4.Add("module_blogroll", module_friendlink)
+            Dim module_blogroll As Dalvitix.Core.Link = Container.NewLink
+            module_blogroll.Href = Blog("adminurl") & "module_edit.aspx?id=11"
+            module_blogroll.Name = Container.Modules("blogroll").Name
+            moduleSubLinks.Add("module_blogroll", module_blogroll)
 
 
-            Dim module_bulletin2 As Dalvitix.Core.Link = Container.NewLink
-            module_bulletin2.Href = Blog("adminurl") & "module_edit.aspx?id=13"
-            module_bulletin2.Name = Container.Modules("misc").Name
-            Sublink4.Add("module_misc", module_bulletin2)
+            Dim module_misc As Dalvitix.Core.Link = Container.NewLink
+            module_misc.Href = Blog("adminurl") & "module_edit.aspx?id=13"
+            module_misc.Name = Container.Modules("misc").Name
+            moduleSubLinks.Add("module_misc", module_misc)
 
 
 
             Dim newlink As Dalvitix.Core.Link = Container.NewLink
             newlink.Href = Blog("adminurl") & "link_edit.aspx"
             newlink.Name = "添加链接"
-            Sublink4.Add("module_newlink", newlink)
-            SubMenuLink.Add("module", Sublink4)
+            moduleSubLinks.Add("module_newlink", newlink)
+            SubMenuLink.Add("module", moduleSubLinks)
 
             '//网站设置
-            Dim Sublink6 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim siteSubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
             Dim site_setting As Dalvitix.Core.Link = Container.NewLink
             site_setting.Href = Blog("adminurl") & "site_setting.aspx"
             site_setting.Name = "网站设置"
-            Sublink6.Add("site_setting", site_setting)
+            siteSubLinks.Add("site_setting", site_setting)
 
             Dim site_spam As Dalvitix.Core.Link = Container.NewLink
             site_spam.Href = Blog("adminurl") & "site_spam.aspx"
             site_spam.Name = "防Spam设置"
-            Sublink6.Add("site_spam", site_spam)
+            siteSubLinks.Add("site_spam", site_spam)
 
             Dim site_email As Dalvitix.Core.Link = Container.NewLink
             site_email.Href = Blog("adminurl") & "site_email.aspx"
             site_email.Name = "邮件发送设置"
-            Sublink6.Add("site_email", site_email)
+            siteSubLinks.Add("site_email", site_email)
 
-            SubMenuLink.Add("site", Sublink6)
+            SubMenuLink.Add("site", siteSubLinks)
 
             '//帐号管理
-            Dim Sublink7 As New Dictionary(Of String, Dalvitix.Core.Link)
+            Dim userSubLinks As New Dictionary(Of String, Dalvitix.Core.Link)
 
             Dim user_setting As Dalvitix.Core.Link = Container.NewLink
             user_setting.Href = Blog("adminurl") & "user_edit.aspx"
             user_setting.Name = "帐号设置"
-            Sublink7.Add("user_setting", user_setting)
+            userSubLinks.Add("user_setting", user_setting)
 
-            SubMenuLink.Add("user", Sublink7)
+            SubMenuLink.Add("user", userSubLinks)
 
         End Sub
 
@@ -486,7 +486,7 @@ Namespace Admin
                 Dim Pages As PageList = Container.GetPageList()
                 If Pages.List() Then
                     For Each m As Dalvitix.Core.Page In Pages.Items
-                        If m.Status = PostStatus.Publish Then
+                        If m.Status = PostStatus.[Public] Then
                             ' Each rule maps an XML-encoded slug plus "(\.aspx)" to the page
                             ' handler. For example, slug "about" with ID 5 gives "about(\.aspx)"
                             ' pointing to "~/cmd/page_single.ashx?id=5". Contains skips a rule
@@ -559,7 +559,7 @@ Namespace Admin
                     Dim newWidth As Integer = 0
                     Dim newHeight As Integer = 0
 
-                    Dim sclae As Double = 0.0
+                    Dim scale As Double = 0.0
                     ' The image is scaled by whichever side exceeds SITE_THUMBNAIL_SIZE more, so
                     ' the thumbnail fits in a square of that size and keeps its aspect ratio. With
                     ' a size of 200 and an 800x600 original, wScale is 4 and hScale is 3, which
@@ -567,16 +567,16 @@ Namespace Admin
                     Dim wScale As Double = originWidth / CType(Container.Config("SITE_THUMBNAIL_SIZE").Value, Integer)
                     Dim hScale As Double = originHeight / CType(Container.Config("SITE_THUMBNAIL_SIZE").Value, Integer)
                     If hScale > wScale Then
-                        sclae = hScale
+                        scale = hScale
                         newHeight = CType(Container.Config("SITE_THUMBNAIL_SIZE").Value, Integer)
                         ' Int truncates the result. With a size of 200 and a 5x2000 original, the
                         ' width comes out as Int(0.5) = 0, the Bitmap constructor throws, and the
                         ' Catch returns Nothing.
-                        newWidth = Int(originWidth / sclae)
+                        newWidth = Int(originWidth / scale)
                     Else
-                        sclae = wScale
+                        scale = wScale
                         newWidth = CType(Container.Config("SITE_THUMBNAIL_SIZE").Value, Integer)
-                        newHeight = Int(originHeight / sclae)
+                        newHeight = Int(originHeight / scale)
                     End If
 
                     ' An image smaller than the limit on both sides keeps its original size and is
@@ -805,7 +805,7 @@ Namespace Admin
             For Each CatalogItem As Dalvitix.Core.Catalog In CatalogList
                 If Not IsNothing(CatalogItem) Then
                     Dim articles As Dalvitix.Core.ArticleList = Container.GetArticleList
-                    articles.List(New String() {"CatalogGUID", "Status"}, New Object() {CatalogItem.GUID, PostStatus.Publish})
+                    articles.List(New String() {"CatalogGUID", "Status"}, New Object() {CatalogItem.GUID, PostStatus.[Public]})
                     CatalogItem.PostCount = articles.Items.Count
                 End If
             Next
@@ -1014,8 +1014,8 @@ Namespace Admin
                             Post.CommentCount = Post.Comments.Count
                         End If
                     Case PostType.Page
-                        Dim ge As Dalvitix.Core.Page = Container.GetPageList.Load(Post)
-                        If Not IsNothing(ge) Then
+                        Dim pageEntry As Dalvitix.Core.Page = Container.GetPageList.Load(Post)
+                        If Not IsNothing(pageEntry) Then
                             Post.GetComments(-1)
                             Post.CommentCount = Post.Comments.Count
                         End If
@@ -1086,16 +1086,16 @@ Namespace Admin
             Dim dic As New Dictionary(Of Guid, Dalvitix.Core.Upload)
             For Each u As Dalvitix.Core.Upload In ImageList
                 If Not IsNothing(u) Then
-                    Dim ou As Dalvitix.Core.Upload = Nothing
-                    Dim uu As Dalvitix.Core.Upload = Nothing
+                    Dim parentUpload As Dalvitix.Core.Upload = Nothing
+                    Dim thumbUpload As Dalvitix.Core.Upload = Nothing
                     If Not dic.ContainsKey(u.GUID) Then dic.Add(u.GUID, u)
                     If u.ParentGUID <> Guid.Empty Then
-                        ou = Container.GetUploadList.Load(u.ParentGUID)
-                        If Not IsNothing(ou) AndAlso Not dic.ContainsKey(ou.GUID) Then dic.Add(ou.GUID, ou)
+                        parentUpload = Container.GetUploadList.Load(u.ParentGUID)
+                        If Not IsNothing(parentUpload) AndAlso Not dic.ContainsKey(parentUpload.GUID) Then dic.Add(parentUpload.GUID, parentUpload)
                     End If
                     If u.ThumbGUID <> Guid.Empty Then
-                        uu = Container.GetUploadList.Load(u.ThumbGUID)
-                        If Not IsNothing(uu) AndAlso Not dic.ContainsKey(uu.GUID) Then dic.Add(uu.GUID, uu)
+                        thumbUpload = Container.GetUploadList.Load(u.ThumbGUID)
+                        If Not IsNothing(thumbUpload) AndAlso Not dic.ContainsKey(thumbUpload.GUID) Then dic.Add(thumbUpload.GUID, thumbUpload)
                     End If
 
                 End If
@@ -1104,8 +1104,7 @@ Namespace Admin
             ' Galleries are collected before deletion and returned, so the caller can recount them
             ' with CountGallery.
             For Each u As Dalvitix.Core.Upload In dic.Values
-                Dim g As Dalvitix.Core.Gallery = Nothing
-                g = Container.GetGalleryList.Load(u.PostGUID)
+                Dim g As Dalvitix.Core.Gallery = Container.GetGalleryList.Load(u.PostGUID)
                 If Not IsNothing(g) AndAlso Not GalleryList.Contains(g) Then
                     GalleryList.Add(g)
                 End If
@@ -1223,7 +1222,7 @@ Namespace Admin
                     Case "statistics"
                         Modules.Add(Me.BuildModules_Statistics(Mdl))
                     Case Else
-                        If Mdl.Type = ModuleType.Html Then
+                        If Mdl.Type = ModuleType.HtmlArea Then
                             Modules.Add(Me.BuildModules_HtmlArea(Mdl))
                         End If
 
@@ -1337,7 +1336,7 @@ Namespace Admin
 
             Dim articles As Dalvitix.Core.ArticleList = Container.GetArticleList
             m.Links.Clear()
-            If articles.List(New String() {"Page", "PageSize", "Status"}, New Object() {1, Container.Config("SITE_MSG_COUNT").Value, PostStatus.Publish}) Then
+            If articles.List(New String() {"Page", "PageSize", "Status"}, New Object() {1, Container.Config("SITE_MSG_COUNT").Value, PostStatus.[Public]}) Then
                 For Each a As Dalvitix.Core.Article In articles.Items
                     a.CheckPassword(String.Empty)
                     Dim l As Dalvitix.Core.Link = Container.NewLink
@@ -1358,16 +1357,15 @@ Namespace Admin
             Dim mod_comments As StringTemplate = ThemeSTG.GetInstanceOf("mod_comments")
 
             Dim comments As Dalvitix.Core.CommentList = Container.GetCommentList
-            Dim clist As New List(Of Dalvitix.Core.Comment)
             m.Links.Clear()
             If Not Container.Config("SITE_COMMENT_CLOSE").Value Then
-                If comments.List(New String() {"Page", "PageSize", "IsSpam", "PostStatus"}, New Object() {1, Container.Config("SITE_MSG_COUNT").Value, False, PostStatus.Publish}) Then
+                If comments.List(New String() {"Page", "PageSize", "IsSpam", "PostStatus"}, New Object() {1, Container.Config("SITE_MSG_COUNT").Value, False, PostStatus.[Public]}) Then
                     For Each c As Dalvitix.Core.Comment In comments.Items
                         Dim l As Dalvitix.Core.Link = Container.NewLink
                         l.Href = c.Url
                         ' Only CR LF pairs are removed; a lone LF stays in the text.
                         Dim content As String = c.Content.Replace(vbCrLf, "")
-                        Dim ntitle As String = ""
+                        Dim excerpt As String = ""
                         Dim count As Integer = 0
                         If Not String.IsNullOrEmpty(content) Then
                             For Each _Char As Char In content
@@ -1384,14 +1382,14 @@ Namespace Admin
                                     count += 1
                                 End If
 
-                                ntitle &= _Char
+                                excerpt &= _Char
                             Next
                         End If
 
                         ' The truncated text overwrites Content on the loaded comments, and those
                         ' same objects are passed to the template below.
-                        c.Content = ntitle
-                        l.Name = HtmlEncode(ntitle)
+                        c.Content = excerpt
+                        l.Name = HtmlEncode(excerpt)
 
                         m.Links.Add(l)
                     Next
@@ -1534,18 +1532,18 @@ Namespace Admin
                 allposts = posts.Items.Count
             End If
 
-            Dim messages As Integer = 0
-            Dim announcements As Integer = 0
+            Dim allComments As Integer = 0
+            Dim nonSpamComments As Integer = 0
             Dim spams As Integer = 0
             Dim comments As Dalvitix.Core.CommentList = Container.GetCommentList
 
             If comments.List Then
                 For Each c As Dalvitix.Core.Comment In comments.Items
-                    ' messages includes spam, so the comment total shown below counts spam as
+                    ' allComments includes spam, so the comment total shown below counts spam as
                     ' well.
-                    messages += 1
+                    allComments += 1
                     If Not c.IsSpam Then
-                        announcements += 1
+                        nonSpamComments += 1
                     Else
                         spams += 1
                     End If
@@ -1577,14 +1575,14 @@ Namespace Admin
 
             Dim s As Dalvitix.Core.Site = Container.GetSiteList.Load(Container.Site.GUID)
             s.UserCount = usercount
-            s.CommentCount = messages
+            s.CommentCount = allComments
             s.CategoryCount = catalogtags
             s.AttachmentCount = uploads
             s.PostCount = allposts
             s.SetConfig("SITE_STATISTICS_ARTICLE_COUNT", articles.ToString)
             s.SetConfig("SITE_STATISTICS_PAGE_COUNT", staticpages.ToString)
             s.SetConfig("SITE_STATISTICS_GALLERY_COUNT", galleries.ToString)
-            s.SetConfig("SITE_STATISTICS_COMMENT_COUNT", announcements.ToString)
+            s.SetConfig("SITE_STATISTICS_COMMENT_COUNT", nonSpamComments.ToString)
             s.SetConfig("SITE_STATISTICS_SPAM_COUNT", spams.ToString)
             s.SetConfig("SITE_STATISTICS_IMAGE_COUNT", images.ToString)
             s.SetConfig("SITE_STATISTICS_TAG_COUNT", tagcount.ToString)
@@ -1593,7 +1591,7 @@ Namespace Admin
 
             m.Intro = String.Empty
             m.Intro &= "文章:" & articles.ToString & "篇<br/>"
-            m.Intro &= "评论:" & messages.ToString & "条 (" & spams.ToString & "条Spam)<br/>"
+            m.Intro &= "评论:" & allComments.ToString & "条 (" & spams.ToString & "条Spam)<br/>"
             m.Intro &= "相册:" & galleries.ToString & "个 (" & images.ToString & "张图片)<br/>"
             m.Intro &= "主题:" & thstring & "<br/>"
 

@@ -27,7 +27,7 @@ Public Class Catalog_List
         End If
 
         Dim template As StringTemplate = AdminSTG.GetTemplateDefinition("admin_catalog_list")
-        Dim ret As Boolean
+        Dim odd As Boolean
         Dim CatalogData As List(Of Dictionary(Of String, Object)) = New List(Of Dictionary(Of String, Object))
         Dim CatalogOptions As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
         Dim cl As CatalogList = Container.GetCatalogList
@@ -52,13 +52,13 @@ Public Class Catalog_List
 
         If cl.List(CatalogOptions) Then
 
-            ' ret alternates for odd and even row styling. The first row gets odd = False.
-            ret = False
+            ' odd alternates for odd and even row styling. The first row gets odd = False.
+            odd = False
 
             For Each cat As Catalog In cl.Items
                 Dim dt As New Dictionary(Of String, Object)
                 dt.Add("id", cat.ID)
-                dt.Add("odd", ret)
+                dt.Add("odd", odd)
                 dt.Add("url", cat.Url)
                 dt.Add("count", cat.PostCount)
                 dt.Add("title", Functions.Current.XmlEncode(cat.Name))
@@ -74,7 +74,7 @@ Public Class Catalog_List
                     dt.Add("isdefault", False)
                 End If
                 CatalogData.Add(dt)
-                ret = Not ret
+                odd = Not odd
             Next
 
             template.SetAttribute("posts", CatalogData)

@@ -21,7 +21,7 @@ Public Class Catalog_Save
 
         If Not IsNothing(context.Request.Form.GetValues("id")) Then
 
-            Dim dd As New Dictionary(Of Integer, String)
+            Dim titlesById As New Dictionary(Of Integer, String)
             ' Each posted field is read on its own, so a title holding a comma stays whole.
             Dim id() As String = context.Request.Form.GetValues("id")
             ' The title array needs at least as many entries as the id array.
@@ -30,18 +30,18 @@ Public Class Catalog_Save
             For i As Integer = 0 To id.Length - 1
                 ' A repeated id makes Dictionary.Add throw, so at most one new (id 0) row is
                 ' accepted per request.
-                dd.Add(CInt(id(i)), Trim(title(i)))
+                titlesById.Add(CInt(id(i)), Trim(title(i)))
             Next
 
-            For Each v As Integer In dd.Keys
+            For Each catalogId As Integer In titlesById.Keys
 
-                If v = 0 Then
+                If catalogId = 0 Then
                     Dim cat As Catalog = Container.NewCatalog
 
                     ' An empty title for a new catalog is silently ignored.
-                    If Not String.IsNullOrEmpty(dd(v)) Then
-                        If IsNothing(Container.Catalogs(dd(v), False)) Then
-                            cat.Name = dd(v)
+                    If Not String.IsNullOrEmpty(titlesById(catalogId)) Then
+                        If IsNothing(Container.Catalogs(titlesById(catalogId), False)) Then
+                            cat.Name = titlesById(catalogId)
                             Container.GetCatalogList.Insert(cat)
                             context.Session("succeedtip") = "分类已添加"
                         Else
@@ -51,12 +51,12 @@ Public Class Catalog_Save
                         End If
                     End If
                 Else
-                    Dim cat As Catalog = Container.Catalogs(v)
+                    Dim cat As Catalog = Container.Catalogs(catalogId)
 
                     For Each ca As Catalog In Container.Catalogs
                         ' A name clash with any other catalog sends the user back. The redirect
                         ' ends the request before SaveCatalog runs.
-                        If ca.ID <> v And String.Compare(ca.Name, dd(v)) = 0 Then
+                        If ca.ID <> catalogId And String.Compare(ca.Name, titlesById(catalogId)) = 0 Then
                             context.Session("warntip") = "分类名称重复"
                             context.Session("succeedtip") = ""
                             context.Response.Redirect(Referrer("catalog_list.aspx"), True)
@@ -64,8 +64,8 @@ Public Class Catalog_Save
                     Next
 
                     ' An empty title keeps the old name, but the catalog is still recounted.
-                    If Not String.IsNullOrEmpty(dd(v)) Then
-                        cat.Name = dd(v)
+                    If Not String.IsNullOrEmpty(titlesById(catalogId)) Then
+                        cat.Name = titlesById(catalogId)
                         cat.ModifiTime = Date.Now
                     End If
                     catalogs.Add(cat)

@@ -16,7 +16,7 @@ Public Class Comment_Approve
 
         Dim comments As New List(Of Comment)
         Dim posts As List(Of Post)
-        Dim ds As New Dictionary(Of Guid, Post)
+        Dim affectedPosts As New Dictionary(Of Guid, Post)
 
         If Not IsNothing(context.Request.QueryString.GetValues("id")) Then
             comments.Add(Container.GetCommentList.Load(CInt(context.Request.QueryString("id"))))
@@ -30,9 +30,9 @@ Public Class Comment_Approve
 
         For Each comment As Comment In comments
             ' Posts are keyed by GUID, so each affected post is loaded and recounted once however
-            ' many of its comments change. ds.Count is the number reported below.
-            If Not ds.ContainsKey(comment.PostGUID) Then
-                ds.Add(comment.PostGUID, Container.GetPostList.Load(comment.PostGUID))
+            ' many of its comments change. affectedPosts.Count is the number reported below.
+            If Not affectedPosts.ContainsKey(comment.PostGUID) Then
+                affectedPosts.Add(comment.PostGUID, Container.GetPostList.Load(comment.PostGUID))
             End If
         Next
 
@@ -47,7 +47,7 @@ Public Class Comment_Approve
 
         posts = New List(Of Post)
 
-        For Each p As Post In ds.Values
+        For Each p As Post In affectedPosts.Values
             posts.Add(p)
         Next
 
@@ -59,7 +59,7 @@ Public Class Comment_Approve
         ' saved.
         SaveModules(BuildModules(New Guid() {Container.Modules("statistics").GUID}))
 
-        context.Session("succeedtip") = "评论已通过,受影响文章(页面,相册)" & ds.Count.ToString & "篇"
+        context.Session("succeedtip") = "评论已通过,受影响文章(页面,相册)" & affectedPosts.Count.ToString & "篇"
 
         System_Terminate()
 

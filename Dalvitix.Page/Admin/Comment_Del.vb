@@ -17,7 +17,7 @@ Public Class Comment_Del
 
         Dim comments As New List(Of Comment)
         Dim posts As List(Of Post)
-        Dim ds As New Dictionary(Of Guid, Post)
+        Dim affectedPosts As New Dictionary(Of Guid, Post)
 
         If Not IsNothing(context.Request.QueryString.GetValues("id")) Then
             comments.Add(Container.GetCommentList.Load(CInt(context.Request.QueryString("id"))))
@@ -32,8 +32,8 @@ Public Class Comment_Del
         ' Posts are collected by GUID before the deletes, so each one is loaded and recounted
         ' once.
         For Each comment As Comment In comments
-            If Not ds.ContainsKey(comment.PostGUID) Then
-                ds.Add(comment.PostGUID, Container.GetPostList.Load(comment.PostGUID))
+            If Not affectedPosts.ContainsKey(comment.PostGUID) Then
+                affectedPosts.Add(comment.PostGUID, Container.GetPostList.Load(comment.PostGUID))
             End If
         Next
 
@@ -49,7 +49,7 @@ Public Class Comment_Del
 
         posts = New List(Of Post)
 
-        For Each p As Post In ds.Values
+        For Each p As Post In affectedPosts.Values
             posts.Add(p)
         Next
 
@@ -58,7 +58,7 @@ Public Class Comment_Del
 
         Container.EndTransaction()
 
-        context.Session("succeedtip") = "评论已删除,受影响文章(页面,相册)" & ds.Count.ToString & "篇"
+        context.Session("succeedtip") = "评论已删除,受影响文章(页面,相册)" & affectedPosts.Count.ToString & "篇"
 
         System_Terminate()
 

@@ -17,7 +17,7 @@ Public Class Comment_Disapprove
 
         Dim comments As New List(Of Comment)
         Dim posts As List(Of Post)
-        Dim ds As New Dictionary(Of Guid, Post)
+        Dim affectedPosts As New Dictionary(Of Guid, Post)
 
         If Not IsNothing(context.Request.QueryString.GetValues("id")) Then
             comments.Add(Container.GetCommentList.Load(CInt(context.Request.QueryString("id"))))
@@ -30,10 +30,10 @@ Public Class Comment_Disapprove
         End If
 
         For Each comment As Comment In comments
-            ' Each post is loaded once per GUID. ds.Count is the affected-post number in the
+            ' Each post is loaded once per GUID. affectedPosts.Count is the affected-post number in the
             ' message.
-            If Not ds.ContainsKey(comment.PostGUID) Then
-                ds.Add(comment.PostGUID, Container.GetPostList.Load(comment.PostGUID))
+            If Not affectedPosts.ContainsKey(comment.PostGUID) Then
+                affectedPosts.Add(comment.PostGUID, Container.GetPostList.Load(comment.PostGUID))
             End If
         Next
 
@@ -49,7 +49,7 @@ Public Class Comment_Disapprove
 
         posts = New List(Of Post)
 
-        For Each p As Post In ds.Values
+        For Each p As Post In affectedPosts.Values
             posts.Add(p)
         Next
 
@@ -61,7 +61,7 @@ Public Class Comment_Disapprove
         ' the post counts were saved.
         SaveModules(BuildModules(New Guid() {Container.Modules("statistics").GUID}))
 
-        context.Session("succeedtip") = "评论已进入审核,受影响文章(页面,相册)" & ds.Count.ToString & "篇"
+        context.Session("succeedtip") = "评论已进入审核,受影响文章(页面,相册)" & affectedPosts.Count.ToString & "篇"
 
         System_Terminate()
 

@@ -26,7 +26,7 @@ Public Class Comment_List
         End If
 
         Dim template As StringTemplate = AdminSTG.GetTemplateDefinition("admin_comment_list")
-        Dim ret As Boolean
+        Dim odd As Boolean
         Dim CommentData As List(Of Dictionary(Of String, Object)) = New List(Of Dictionary(Of String, Object))
         Dim CommentOptions As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
         Dim cl As CommentList = Container.GetCommentList
@@ -51,13 +51,13 @@ Public Class Comment_List
 
         If cl.List(CommentOptions) Then
 
-            ' ret alternates for odd and even row styling, starting with odd = False.
-            ret = False
+            ' odd alternates for odd and even row styling, starting with odd = False.
+            odd = False
 
             For Each com As Comment In cl.Items
                 Dim dt As New Dictionary(Of String, Object)
                 dt.Add("id", com.ID)
-                dt.Add("odd", ret)
+                dt.Add("odd", odd)
                 dt.Add("url", com.Url)
                 dt.Add("viewurl", Blog("adminurl") & "comment_view.aspx?id=" & com.ID.ToString)
                 ' Text is cut to 20 characters (names to 16) before encoding, so the cut can never
@@ -70,7 +70,7 @@ Public Class Comment_List
                 ' "g" is the short date and time of the current culture.
                 dt.Add("date", Functions.Current.XmlEncode(com.CreateTime.ToString("g")))
                 CommentData.Add(dt)
-                ret = Not ret
+                odd = Not odd
             Next
 
             template.SetAttribute("comments", CommentData)

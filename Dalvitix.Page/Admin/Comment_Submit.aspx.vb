@@ -15,9 +15,9 @@ Namespace Admin
 
             If Container.Config("SITE_COMMENT_VALIDA").Value AndAlso Not CheckLogin(False) Then
                 If Not IsNothing(context.Request.Form.GetValues("q")) And Not IsNothing(context.Request.Form.GetValues("a")) Then
-                    Dim rquestId As String = context.Request.Form("q")
+                    Dim questionId As String = context.Request.Form("q")
                     Dim answer As String = context.Request.Form("a")
-                    If Not Functions.Current.CheckQuestionAnswer(Container.QuestionConfig, "", CInt(rquestId), answer) Then
+                    If Not Functions.Current.CheckQuestionAnswer(Container.QuestionConfig, "", CInt(questionId), answer) Then
                         Call ShowError("验证答案错误.")
                     End If
                 Else
@@ -141,14 +141,14 @@ Namespace Admin
                 '如果不是垃圾评论的话,增加cookie信息
                 Dim guestname As New HttpCookie("guest_name", HttpUtility.UrlEncode(comment.Name))
                 Dim guestemail As New HttpCookie("guest_email", HttpUtility.UrlEncode(comment.Email))
-                Dim gueturl As New HttpCookie("guest_url", HttpUtility.UrlEncode(comment.HomePage))
+                Dim guesturl As New HttpCookie("guest_url", HttpUtility.UrlEncode(comment.HomePage))
                 '一年有效
                 guestname.Expires = DateTime.Now.AddYears(1)
                 guestemail.Expires = DateTime.Now.AddYears(1)
-                gueturl.Expires = DateTime.Now.AddYears(1)
+                guesturl.Expires = DateTime.Now.AddYears(1)
                 context.Response.SetCookie(guestname)
                 context.Response.SetCookie(guestemail)
-                context.Response.SetCookie(gueturl)
+                context.Response.SetCookie(guesturl)
             End If
 
             Call SaveComments(comment)

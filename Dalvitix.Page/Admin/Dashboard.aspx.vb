@@ -36,18 +36,18 @@ Public Class Dashboard
         ' 5,000,000 bytes gives 4.768..., which shows as "4.76".
         Admin.Add("database", "~/App_Data/dalvitix.db (" & Left((My.Computer.FileSystem.GetFileInfo(Container.MapPath("~\App_Data\dalvitix.db")).Length / (1024 * 1024)).ToString(), 4) & " MB)")
         Dim totalLength As Long = 0
-        Dim match As String, lastmatch As String = ""
+        Dim filePath As String
         Dim files As ReadOnlyCollection(Of String)
         Dim fileslist As List(Of String) = New List(Of String)
 
         ' Counts every file in the upload directory and all of its subdirectories.
         files = My.Computer.FileSystem.GetFiles(Container.MapPath("~/" & Container.Config("SITE_UPLOAD_DIRECTORY").Value), FileIO.SearchOption.SearchAllSubDirectories, "*.*")
 
-        For Each match In files
+        For Each filePath In files
             ' A file removed after the listing is skipped, so its Length is never read.
-            If My.Computer.FileSystem.FileExists(match) Then
-                fileslist.Add(match)
-                totalLength = totalLength + My.Computer.FileSystem.GetFileInfo(match).Length
+            If My.Computer.FileSystem.FileExists(filePath) Then
+                fileslist.Add(filePath)
+                totalLength = totalLength + My.Computer.FileSystem.GetFileInfo(filePath).Length
             End If
         Next
         Admin.Add("attachment", fileslist.Count.ToString() & "个文件 (合计" & Left((totalLength / (1024 * 1024)).ToString(), 4) & " MB)")
@@ -92,18 +92,18 @@ Public Class Dashboard
         Dim lastarticles As New List(Of Dictionary(Of String, Object))
         Dim lastcomments As New List(Of Dictionary(Of String, Object))
 
-        Dim request As New Dictionary(Of String, Object)
-        Dim homepages As ArticleList = Container.GetArticleList
-        Dim messages As CommentList = Container.GetCommentList
+        Dim listOptions As New Dictionary(Of String, Object)
+        Dim articles As ArticleList = Container.GetArticleList
+        Dim comments As CommentList = Container.GetCommentList
 
         ' Shows page 1 with 5 rows, so the latest five posts.
-        request.Add("Page", 1)
-        request.Add("PageSize", 5)
-        If homepages.List(request) Then
+        listOptions.Add("Page", 1)
+        listOptions.Add("PageSize", 5)
+        If articles.List(listOptions) Then
             Dim lastarticle As Article, d As Dictionary(Of String, Object)
             ' odd alternates per row, starting at False, for row striping.
             Dim odd As Boolean = False
-            For Each lastarticle In homepages.Items
+            For Each lastarticle In articles.Items
                 d = New Dictionary(Of String, Object)
                 d.Add("id", lastarticle.ID)
                 d.Add("odd", odd)
@@ -121,26 +121,26 @@ Public Class Dashboard
             st.SetAttribute("lastarticles", lastarticles)
         End If
 
-        ' The same request dictionary is reused, so comments also get page 1 with 5 rows,
+        ' The same listOptions dictionary is reused, so comments also get page 1 with 5 rows,
         ' excluding spam. Each key is added only once, because Dictionary.Add throws on a
         ' duplicate key.
-        request.Add("IsSpam", False)
-        If messages.List(request) Then
-            Dim lastmessage As Comment
+        listOptions.Add("IsSpam", False)
+        If comments.List(listOptions) Then
+            Dim lastcomment As Comment
             Dim d As Dictionary(Of String, Object)
             Dim odd As Boolean = False
-            For Each lastmessage In messages.Items
+            For Each lastcomment In comments.Items
                 d = New Dictionary(Of String, Object)
-                d.Add("id", lastmessage.ID)
+                d.Add("id", lastcomment.ID)
                 d.Add("odd", odd)
-                d.Add("url", lastmessage.Url)
-                d.Add("viewurl", Blog("adminurl") & "comment_view.aspx?id=" + lastmessage.ID.ToString())
-                d.Add("content", Functions.Current.XmlEncode(lastmessage.Content))
-                d.Add("author", Functions.Current.XmlEncode(lastmessage.Name))
-                d.Add("delurl", Blog("adminurl") & "comment_del.aspx?id=" + lastmessage.ID.ToString())
-                d.Add("disapproveurl", Blog("adminurl") & "comment_disapprove.aspx?id=" + lastmessage.ID.ToString())
-                d.Add("approveurl", Blog("adminurl") & "comment_approve.aspx?id=" + lastmessage.ID.ToString())
-                d.Add("date", Functions.Current.XmlEncode(lastmessage.CreateTime.ToString("g")))
+                d.Add("url", lastcomment.Url)
+                d.Add("viewurl", Blog("adminurl") & "comment_view.aspx?id=" + lastcomment.ID.ToString())
+                d.Add("content", Functions.Current.XmlEncode(lastcomment.Content))
+                d.Add("author", Functions.Current.XmlEncode(lastcomment.Name))
+                d.Add("delurl", Blog("adminurl") & "comment_del.aspx?id=" + lastcomment.ID.ToString())
+                d.Add("disapproveurl", Blog("adminurl") & "comment_disapprove.aspx?id=" + lastcomment.ID.ToString())
+                d.Add("approveurl", Blog("adminurl") & "comment_approve.aspx?id=" + lastcomment.ID.ToString())
+                d.Add("date", Functions.Current.XmlEncode(lastcomment.CreateTime.ToString("g")))
                 lastcomments.Add(d)
                 odd = Not odd
             Next

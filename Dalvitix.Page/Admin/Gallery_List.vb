@@ -255,7 +255,7 @@ Public Class Gallery_Save
         Dim _gallery As Gallery, _sortlist As String, _removelist As String, _dellist As String
         Dim _sortuploadidlist As New List(Of Integer), _removeuploadidlist As New List(Of Integer), _deluploadidlist As New List(Of Integer)
         Dim _galleries As List(Of Gallery)
-        Dim _uploadchangelist As New Dictionary(Of System.Guid, Gallery)
+        Dim _changedgalleries As New Dictionary(Of System.Guid, Gallery)
         If CInt(context.Request.Form("id")) = 0 Then
             _gallery = Container.NewGallery()
         Else
@@ -268,12 +268,12 @@ Public Class Gallery_Save
         ' from an empty one.
         If Not IsNothing(context.Request.Form.GetValues("sort")) Then
             _sortlist = context.Request.Form("sort")
-            For Each _linkidtext As String In _sortlist.Split(",")
-                _linkidtext = Trim(_linkidtext)
-                If Not String.IsNullOrEmpty(_linkidtext) Then
+            For Each _uploadidtext As String In _sortlist.Split(",")
+                _uploadidtext = Trim(_uploadidtext)
+                If Not String.IsNullOrEmpty(_uploadidtext) Then
                     ' Blank tokens are skipped, so "3, ,5" yields 3 and 5. A non-numeric token
                     ' makes CInt throw.
-                    _sortuploadidlist.Add(CInt(_linkidtext))
+                    _sortuploadidlist.Add(CInt(_uploadidtext))
                 End If
             Next
             If _sortuploadidlist.Count > 0 Then
@@ -281,32 +281,32 @@ Public Class Gallery_Save
                 ' Sort, remove and delete take effect only for a gallery that already has an ID.
                 ' For a new gallery (form id 0) the posted image ids are parsed and then ignored.
                 If _gallery.ID > 0 Then
-                    For Each _linkid As Integer In _sortuploadidlist
+                    For Each _uploadid As Integer In _sortuploadidlist
                         ' Ids that do not load are dropped without notice.
-                        Dim _uploadinfo As Dalvitix.Core.Upload = Container.GetUploadList.Load(_linkid)
+                        Dim _uploadinfo As Dalvitix.Core.Upload = Container.GetUploadList.Load(_uploadid)
                         If Not IsNothing(_uploadinfo) Then
                             _sortuploadlist.Add(_uploadinfo)
                         End If
                     Next
 
-                    For Each _link As Dalvitix.Core.Upload In _sortuploadlist
+                    For Each _upload As Dalvitix.Core.Upload In _sortuploadlist
                         ' The image's current PostGUID must be read before it is overwritten
                         ' below, so that the gallery it leaves gets recounted too. When no gallery
                         ' loads for that GUID, for example an unassigned image, nothing is
                         ' recorded.
-                        If Not _uploadchangelist.ContainsKey(_link.PostGUID) Then
-                            Dim _oldlink As Gallery = Container.GetGalleryList.Load(_link.PostGUID)
-                            If Not IsNothing(_oldlink) Then
-                                _uploadchangelist.Add(_oldlink.GUID, _oldlink)
+                        If Not _changedgalleries.ContainsKey(_upload.PostGUID) Then
+                            Dim _oldgallery As Gallery = Container.GetGalleryList.Load(_upload.PostGUID)
+                            If Not IsNothing(_oldgallery) Then
+                                _changedgalleries.Add(_oldgallery.GUID, _oldgallery)
                             End If
                         End If
-                        _link.PostGUID = _gallery.GUID
-                        Container.GetUploadList.Update(_link.ID, _link)
+                        _upload.PostGUID = _gallery.GUID
+                        Container.GetUploadList.Update(_upload.ID, _upload)
                     Next
 
                     ' The target gallery is also recounted, because it gains the moved images.
-                    If Not _uploadchangelist.ContainsKey(_gallery.GUID) Then
-                        _uploadchangelist.Add(_gallery.GUID, _gallery)
+                    If Not _changedgalleries.ContainsKey(_gallery.GUID) Then
+                        _changedgalleries.Add(_gallery.GUID, _gallery)
                     End If
 
 
@@ -315,50 +315,50 @@ Public Class Gallery_Save
         End If
         If Not IsNothing(context.Request.Form.GetValues("remove")) Then
             _removelist = context.Request.Form("remove")
-            For Each _linkidtext As String In _removelist.Split(",")
-                _linkidtext = Trim(_linkidtext)
-                If Not String.IsNullOrEmpty(_linkidtext) Then
-                    _removeuploadidlist.Add(CInt(_linkidtext))
+            For Each _uploadidtext As String In _removelist.Split(",")
+                _uploadidtext = Trim(_uploadidtext)
+                If Not String.IsNullOrEmpty(_uploadidtext) Then
+                    _removeuploadidlist.Add(CInt(_uploadidtext))
                 End If
             Next
             If _removeuploadidlist.Count > 0 Then
                 Dim _removeuploadlist As New List(Of Dalvitix.Core.Upload)
                 If _gallery.ID > 0 Then
-                    For Each _linkid As Integer In _removeuploadidlist
-                        Dim _uploadinfo As Dalvitix.Core.Upload = Container.GetUploadList.Load(_linkid)
+                    For Each _uploadid As Integer In _removeuploadidlist
+                        Dim _uploadinfo As Dalvitix.Core.Upload = Container.GetUploadList.Load(_uploadid)
                         If Not IsNothing(_uploadinfo) Then
                             _removeuploadlist.Add(_uploadinfo)
                         End If
                     Next
 
-                    For Each _link As Dalvitix.Core.Upload In _removeuploadlist
-                        If Not _uploadchangelist.ContainsKey(_link.PostGUID) Then
-                            Dim _oldlink As Gallery = Container.GetGalleryList.Load(_link.PostGUID)
-                            If Not IsNothing(_oldlink) Then
-                                _uploadchangelist.Add(_oldlink.GUID, _oldlink)
+                    For Each _upload As Dalvitix.Core.Upload In _removeuploadlist
+                        If Not _changedgalleries.ContainsKey(_upload.PostGUID) Then
+                            Dim _oldgallery As Gallery = Container.GetGalleryList.Load(_upload.PostGUID)
+                            If Not IsNothing(_oldgallery) Then
+                                _changedgalleries.Add(_oldgallery.GUID, _oldgallery)
                             End If
                         End If
                         ' Guid.Empty marks an image as unassigned. Gallery_Sort lists exactly the
                         ' uploads with this PostGUID.
-                        _link.PostGUID = Guid.Empty
-                        Container.GetUploadList.Update(_link.ID, _link)
+                        _upload.PostGUID = Guid.Empty
+                        Container.GetUploadList.Update(_upload.ID, _upload)
                     Next
                 End If
             End If
         End If
         If Not IsNothing(context.Request.Form.GetValues("del")) Then
             _dellist = context.Request.Form("del")
-            For Each _linkidtext As String In _dellist.Split(",")
-                _linkidtext = Trim(_linkidtext)
-                If Not String.IsNullOrEmpty(_linkidtext) Then
-                    _deluploadidlist.Add(CInt(_linkidtext))
+            For Each _uploadidtext As String In _dellist.Split(",")
+                _uploadidtext = Trim(_uploadidtext)
+                If Not String.IsNullOrEmpty(_uploadidtext) Then
+                    _deluploadidlist.Add(CInt(_uploadidtext))
                 End If
             Next
             If _deluploadidlist.Count > 0 Then
                 Dim _deluploadlist As New List(Of Dalvitix.Core.Upload)
                 If _gallery.ID > 0 Then
-                    For Each _linkid As Integer In _deluploadidlist
-                        Dim _uploadinfo As Dalvitix.Core.Upload = Container.GetUploadList.Load(_linkid)
+                    For Each _uploadid As Integer In _deluploadidlist
+                        Dim _uploadinfo As Dalvitix.Core.Upload = Container.GetUploadList.Load(_uploadid)
                         If Not IsNothing(_uploadinfo) Then
                             _deluploadlist.Add(_uploadinfo)
                         End If
@@ -367,8 +367,8 @@ Public Class Gallery_Save
                     ' merged so that each one is saved once.
                     _galleries = DelImages(_deluploadlist)
                     For Each _g As Gallery In _galleries
-                        If Not _uploadchangelist.ContainsKey(_g.GUID) Then
-                            _uploadchangelist.Add(_g.GUID, _g)
+                        If Not _changedgalleries.ContainsKey(_g.GUID) Then
+                            _changedgalleries.Add(_g.GUID, _g)
                         End If
                     Next
                 End If
@@ -388,7 +388,7 @@ Public Class Gallery_Save
             If Not IsNothing(context.Request.Form.GetValues("status")) Then
                 _gallery.Status = PostStatus.Draft
             Else
-                _gallery.Status = PostStatus.Published
+                _gallery.Status = PostStatus.[Public]
             End If
         End If
 
@@ -400,8 +400,8 @@ Public Class Gallery_Save
                 _gallery.CoverID = CInt(context.Request.Form("cover"))
             End If
             ' A cover change alone is enough to put this gallery on the save list.
-            If Not _uploadchangelist.ContainsKey(_gallery.GUID) Then
-                _uploadchangelist.Add(_gallery.GUID, _gallery)
+            If Not _changedgalleries.ContainsKey(_gallery.GUID) Then
+                _changedgalleries.Add(_gallery.GUID, _gallery)
             End If
         End If
 
@@ -427,11 +427,11 @@ Public Class Gallery_Save
             context.Session("succeedtip") = "相册新建成功"
         Else
             Dim _gallerylist As New List(Of Gallery)
-            ' In the edit path only galleries collected in _uploadchangelist reach SaveGallerys.
+            ' In the edit path only galleries collected in _changedgalleries reach SaveGallerys.
             ' The edited gallery is among them only if a sort or cover step added it.
-            For Each _uploadinfolog As Gallery In _uploadchangelist.Values
-                If Not IsNothing(_uploadinfolog) Then
-                    _gallerylist.Add(_uploadinfolog)
+            For Each _changedgallery As Gallery In _changedgalleries.Values
+                If Not IsNothing(_changedgallery) Then
+                    _gallerylist.Add(_changedgallery)
                 End If
             Next
             SaveGallerys(CountGallery(_gallerylist))

@@ -15,27 +15,27 @@ Namespace Admin
 			End If
 			If IsNothing(context.Request.Form.GetValues("check")) = False Then
 				Dim idArrStr As String = context.Request.Form("check")
-				Dim idArr() As String = idArrStr.Split(Char.Parse(","))
+				Dim idArr() As String = idArrStr.Split(","c)
 				For Each id As String In idArr
 					tags.Add(Container.Tags(CInt(id)))
 				Next
 			End If
 
 			For Each tag As Core.Tag In tags
-				Dim objList As Core.ArticleList = Container.GetArticleList
-				If objList.List(New String() {"TagGUID"}, New Object() {tag.GUID}) Then
-					For Each model As Core.Article In objList.Items
-						If articles.ContainsKey(model.GUID) = False Then
-							articles.Add(model.GUID, model)
+				Dim taggedArticles As Core.ArticleList = Container.GetArticleList
+				If taggedArticles.List(New String() {"TagGUID"}, New Object() {tag.GUID}) Then
+					For Each article As Core.Article In taggedArticles.Items
+						If articles.ContainsKey(article.GUID) = False Then
+							articles.Add(article.GUID, article)
 						End If
 					Next
 				End If
 			Next
 
 			For Each tag As Core.Tag In tags
-				For Each model As Core.Article In articles.Values
-					model.TagsGUID.Remove(tag.GUID)
-					model.ModifiTime = Date.Now
+				For Each article As Core.Article In articles.Values
+					article.TagsGUID.Remove(tag.GUID)
+					article.ModifiTime = Date.Now
 				Next
 			Next
 
@@ -44,8 +44,8 @@ Namespace Admin
 				For Each tag As Core.Tag In tags
 					.GetTagList.Del(tag.ID)
 				Next
-				For Each model As Core.Article In articles.Values
-					.GetArticleList.Update(model.ID, model)
+				For Each article As Core.Article In articles.Values
+					.GetArticleList.Update(article.ID, article)
 				Next
 				.EndTransaction()
 			End With

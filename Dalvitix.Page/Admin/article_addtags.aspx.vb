@@ -13,28 +13,28 @@ Namespace Admin
 
             CheckLogin(True)
 
-            Dim STG As StringTemplate
-            Dim str_tags As String
+            Dim template As StringTemplate
+            Dim tagLinks As String
 
-            Dim my_tags As New List(Of Tag)
+            Dim tags As New List(Of Tag)
             For Each tag As Tag In Container.Tags
-                my_tags.Add(tag)
+                tags.Add(tag)
             Next
 
-            my_tags.Sort(AddressOf CompareTagbyPostCount)
-            str_tags = String.Empty
-            For index As Integer = 0 To my_tags.Count - 1
+            tags.Sort(AddressOf CompareTagbyPostCount)
+            tagLinks = String.Empty
+            For index As Integer = 0 To tags.Count - 1
                 If index > 100 Then
                     Exit For
                 Else
-                    str_tags = str_tags & "<span style='padding:5px;'><a href='#' class='addtags' onclick='AddTags(jQuery(this).html())'>" & context.Server.HtmlEncode(my_tags(index).Name) & "</a></span>"
+                    tagLinks = tagLinks & "<span style='padding:5px;'><a href='#' class='addtags' onclick='AddTags(jQuery(this).html())'>" & context.Server.HtmlEncode(tags(index).Name) & "</a></span>"
                 End If
             Next
 
-            STG = AdminSTG.GetTemplateDefinition("admin_article_addtags")
-            STG.SetAttribute("tags", str_tags)
+            template = AdminSTG.GetTemplateDefinition("admin_article_addtags")
+            template.SetAttribute("tags", tagLinks)
 
-            context.Response.Write(STG.ToString())
+            context.Response.Write(template.ToString())
 
             System_Terminate()
         End Sub

@@ -19,7 +19,7 @@ Namespace Admin
 
             If Not IsNothing(context.Request.Form.GetValues("check")) Then
                 Dim checkvalue As String = context.Request.Form("check")
-                Dim checkvalues() As String = checkvalue.Split(Char.Parse(","))
+                Dim checkvalues() As String = checkvalue.Split(","c)
 
                 For Each checkvalue In checkvalues
                     idlist.Add(checkvalue)

@@ -27,12 +27,12 @@ Namespace Admin
                 LoadMenu("content", "content_article_edit")
             End If
 
-            Dim template_option As String = ""
+            Dim catalogOptions As String = ""
             For Each catalog As Catalog In Container.Catalogs
                 If article.CatalogGUID = catalog.GUID Then
-                    template_option = template_option & "<option selected=""selected"">" & Dalvitix.Common.Functions.Current.XmlEncode(catalog.Name) & "</option>"
+                    catalogOptions = catalogOptions & "<option selected=""selected"">" & Dalvitix.Common.Functions.Current.XmlEncode(catalog.Name) & "</option>"
                 Else
-                    template_option = template_option & "<option>" & Dalvitix.Common.Functions.Current.XmlEncode(catalog.Name) & "</option>"
+                    catalogOptions = catalogOptions & "<option>" & Dalvitix.Common.Functions.Current.XmlEncode(catalog.Name) & "</option>"
                 End If
             Next
 
@@ -44,11 +44,11 @@ Namespace Admin
             postTemplateData.Add("time", Dalvitix.Common.Functions.Current.XmlEncode(article.CreateTime.ToString("T")))
             postTemplateData.Add("isclose", article.IsClose)
             postTemplateData.Add("password", article.PassWord)
-            postTemplateData.Add("optioncatalog", template_option)
+            postTemplateData.Add("optioncatalog", catalogOptions)
             postTemplateData.Add("status", article.Status)
             postTemplateData.Add("istop", article.IsTop)
 
-            Dim STG As StringTemplate = AdminSTG.GetTemplateDefinition("admin_article_edit")
+            Dim template As StringTemplate = AdminSTG.GetTemplateDefinition("admin_article_edit")
 
             Blog("title") = Blog("name") & " &raquo; 编辑文章"
 
@@ -59,13 +59,13 @@ Namespace Admin
                 Admin("title") = Admin("title") & "<span class='note'>(这是一篇草稿)</span>"
             End If
 
-            STG.SetAttribute("post", postTemplateData)
+            template.SetAttribute("post", postTemplateData)
 
-            STG.SetAttribute("admin", Admin)
-            STG.SetAttribute("blog", Blog)
-            STG.SetAttribute("container", Container)
+            template.SetAttribute("admin", Admin)
+            template.SetAttribute("blog", Blog)
+            template.SetAttribute("container", Container)
 
-            context.Response.Write(STG.ToString())
+            context.Response.Write(template.ToString())
 
             System_Terminate()
         End Sub

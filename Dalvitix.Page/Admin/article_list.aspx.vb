@@ -22,11 +22,11 @@ Namespace Admin
                 LoadMenu("content", "")
             End If
 
-            Dim STG As StringTemplate = AdminSTG.GetTemplateDefinition("admin_article_list")
+            Dim template As StringTemplate = AdminSTG.GetTemplateDefinition("admin_article_list")
             Dim list As New List(Of Dictionary(Of String, Object))
             Dim data As New Dictionary(Of String, Object)
             Dim postlist As ArticleList = Container.GetArticleList()
-            Dim template_catalogtags As String
+            Dim catalogOptions As String
             Blog("title") = Blog("name") & " &raquo; 文章列表"
 
             Blog("footer") = Blog("footer") & "<!-- " & Container.QueryCount.ToString & " queries. " & Container.StopWatch.RunTime & " millisecond. -->"
@@ -89,22 +89,22 @@ Namespace Admin
                     odd = Not odd
                 Next
 
-                STG.SetAttribute("posts", list)
+                template.SetAttribute("posts", list)
             End If
 
-            template_catalogtags = ""
+            catalogOptions = ""
             For Each Catalog As Catalog In Container.Catalogs
-                template_catalogtags = template_catalogtags & "<option>" & Dalvitix.Common.Functions.Current.XmlEncode(Catalog.Name) & "</option>"
+                catalogOptions = catalogOptions & "<option>" & Dalvitix.Common.Functions.Current.XmlEncode(Catalog.Name) & "</option>"
             Next
 
-            STG.SetAttribute("optioncatalog", template_catalogtags)
+            template.SetAttribute("optioncatalog", catalogOptions)
 
-            STG.SetAttribute("pagebar", postlist.PageBar)
-            STG.SetAttribute("admin", Admin)
-            STG.SetAttribute("blog", Blog)
-            STG.SetAttribute("container", Container)
+            template.SetAttribute("pagebar", postlist.PageBar)
+            template.SetAttribute("admin", Admin)
+            template.SetAttribute("blog", Blog)
+            template.SetAttribute("container", Container)
 
-            context.Response.Write(STG.ToString())
+            context.Response.Write(template.ToString())
 
             System_Terminate()
         End Sub

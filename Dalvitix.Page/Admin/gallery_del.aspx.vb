@@ -29,7 +29,7 @@ Public Class Gallery_Del
         End If
         If Not IsNothing(context.Request.Form.GetValues("check")) Then
             value = context.Request.Form("check")
-            items = value.Split(Char.Parse(","))
+            items = value.Split(","c)
             For Each item In items
                 checklist.Add(CInt(item))
             Next

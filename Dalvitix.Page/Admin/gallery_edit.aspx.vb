@@ -45,49 +45,49 @@ Public Class Gallery_Edit
         postData.Add("time", Functions.Current.XmlEncode(currentGallery.CreateTime.ToString("T")))
         postData.Add("isclose", currentGallery.IsClose)
         ' Only status 1 counts as public.
-        postData.Add("ispublic", IIf(currentGallery.Status = 1, True, False))
+        postData.Add("ispublic", currentGallery.Status = PostStatus.[Public])
         postData.Add("status", currentGallery.Status)
         postData.Add("coverurl", currentGallery.CoverUrl)
         postData.Add("cover", currentGallery.CoverID)
 
-        Dim st2 As StringTemplate = AdminSTG.GetTemplateDefinition("admin_gallery_edit")
+        Dim template As StringTemplate = AdminSTG.GetTemplateDefinition("admin_gallery_edit")
 
         Dim uploads As New List(Of Dictionary(Of String, Object))
-        Dim i2 As Boolean
-        Dim line2 As Upload, d2 As Dictionary(Of String, Object)
-        Dim _upload As Upload
+        Dim odd As Boolean
+        Dim uploadItem As Upload, row As Dictionary(Of String, Object)
+        Dim parentUpload As Upload
         ' uploads is set only when the current page has images, but pagebar is always set.
         If currentGallery.UploadList.Items.Count > 0 Then
-            i2 = False
-            For Each line2 In currentGallery.UploadList.Items
-                d2 = New Dictionary(Of String, Object)
-                d2.Add("id", line2.ID)
-                d2.Add("odd", i2)
-                d2.Add("url", line2.Url)
+            odd = False
+            For Each uploadItem In currentGallery.UploadList.Items
+                row = New Dictionary(Of String, Object)
+                row.Add("id", uploadItem.ID)
+                row.Add("odd", odd)
+                row.Add("url", uploadItem.Url)
 
                 ' An upload with a loadable parent links to the parent's URL, and otherwise to its
                 ' own.
-                _upload = Container.GetUploadList().Load(line2.ParentGUID)
-                If Not IsNothing(_upload) Then d2.Add("originalurl", _upload.Url) Else d2.Add("originalurl", line2.Url)
+                parentUpload = Container.GetUploadList().Load(uploadItem.ParentGUID)
+                If Not IsNothing(parentUpload) Then row.Add("originalurl", parentUpload.Url) Else row.Add("originalurl", uploadItem.Url)
 
-                d2.Add("originalname", Functions.Current.XmlEncode(line2.OriginalName))
-                d2.Add("title", Functions.Current.XmlEncode(line2.Title))
-                d2.Add("size", line2.SizeText)
+                row.Add("originalname", Functions.Current.XmlEncode(uploadItem.OriginalName))
+                row.Add("title", Functions.Current.XmlEncode(uploadItem.Title))
+                row.Add("size", uploadItem.SizeText)
 
-                d2.Add("intro", Functions.Current.XmlEncode(line2.Intro))
-                d2.Add("name", Functions.Current.XmlEncode(line2.Name))
-                d2.Add("author", Functions.Current.XmlEncode(Container.Users(line2.UserGUID).Name))
+                row.Add("intro", Functions.Current.XmlEncode(uploadItem.Intro))
+                row.Add("name", Functions.Current.XmlEncode(uploadItem.Name))
+                row.Add("author", Functions.Current.XmlEncode(Container.Users(uploadItem.UserGUID).Name))
 
-                d2.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" + line2.ID.ToString())
-                d2.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" + line2.ID.ToString())
-                d2.Add("date", Functions.Current.XmlEncode(line2.CreateTime.ToString("d")))
+                row.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" + uploadItem.ID.ToString())
+                row.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" + uploadItem.ID.ToString())
+                row.Add("date", Functions.Current.XmlEncode(uploadItem.CreateTime.ToString("d")))
 
-                uploads.Add(d2)
-                i2 = Not i2
+                uploads.Add(row)
+                odd = Not odd
             Next
-            st2.SetAttribute("uploads", uploads)
+            template.SetAttribute("uploads", uploads)
         End If
-        st2.SetAttribute("pagebar", currentGallery.UploadList.PageBar)
+        template.SetAttribute("pagebar", currentGallery.UploadList.PageBar)
 
         Blog("title") = Blog("name") & " &raquo; 编辑相册"
 
@@ -97,12 +97,12 @@ Public Class Gallery_Edit
         ' exactly matches the GUID's string form, case-sensitively.
         Admin("title") = "编辑相册" + IIf(currentGallery.Name.Length <> 0, " - <a href='" & currentGallery.Url & "' target='_blank' class='link'>" & Functions.Current.XmlEncode(currentGallery.Name) & IIf(String.Compare(Container.Config("SITE_DEFAULT_GALLERY").Value, currentGallery.GUID.ToString()) = 0, "(默认相册)", "") & "</a>", "")
 
-        st2.SetAttribute("post", postData)
-        st2.SetAttribute("admin", Admin)
-        st2.SetAttribute("blog", Blog)
-        st2.SetAttribute("container", Container)
+        template.SetAttribute("post", postData)
+        template.SetAttribute("admin", Admin)
+        template.SetAttribute("blog", Blog)
+        template.SetAttribute("container", Container)
 
-        context.Response.Write(st2.ToString())
+        context.Response.Write(template.ToString())
 
         System_Terminate()
     End Sub

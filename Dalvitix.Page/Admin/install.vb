@@ -19,7 +19,7 @@ Namespace Admin
 			
 			'加载模板
 			Dim admin_error As New StringTemplate(LoadStringTemplateWithResource("admin_error"))
-			Dim Install As New Dictionary(Of String, String)
+			Dim installBlog As New Dictionary(Of String, String)
 			Dim username As String, sitename As String, tips As String, blogaccount As String
 			Dim blogpassword As String, rewriteurl As String
 			tips = String.Empty
@@ -28,7 +28,7 @@ Namespace Admin
 			blogaccount = String.Empty
 			blogpassword = String.Empty
 			rewriteurl = String.Empty
-			Install.Add("producturl", "http://www.blogsoft.example/")
+			installBlog.Add("producturl", "http://www.blogsoft.example/")
 			
 			For i As Integer = 1 To 1
 				If IsNothing(context.Request.Form.GetValues("sitename")) = False AndAlso _
@@ -63,29 +63,29 @@ Namespace Admin
 					End If
 
 
-					Install.Add("error", "<b>Dutory程序已安装成功!</b></p>")
-					Install("error") &= "<div class='tip'><div class='succeedtip'>系统数据库已建立</div></div>"
-					Install("error") &= "<p><a href='" & Referrer(context.Request.Url.ToString).ToLower.Replace("install.aspx", "") & "'>回到首页,开始使用Dutory.</a></p>"
+					installBlog.Add("error", "<b>Dutory程序已安装成功!</b></p>")
+					installBlog("error") &= "<div class='tip'><div class='succeedtip'>系统数据库已建立</div></div>"
+					installBlog("error") &= "<p><a href='" & Referrer(context.Request.Url.ToString).ToLower.Replace("install.aspx", "") & "'>回到首页,开始使用Dutory.</a></p>"
 
 
 					'初始化容器
-					Dim Container As Container = TryCast(System.Reflection.Assembly.Load(ConfigurationManager.AppSettings("Dalvitix_Container_AssemblyName")).CreateInstance(ConfigurationManager.AppSettings("Dalvitix_Container_TypeName")), Dalvitix.Core.Container)
+					Dim newContainer As Container = TryCast(System.Reflection.Assembly.Load(ConfigurationManager.AppSettings("Dalvitix_Container_AssemblyName")).CreateInstance(ConfigurationManager.AppSettings("Dalvitix_Container_TypeName")), Dalvitix.Core.Container)
 
 					'创建数据库
-					Container.GetType().GetMethod("CreateDataBase").Invoke(Nothing, New Object(0) {Utility.Current.MapPath("~/App_Data/dalvitix.db")})
+					newContainer.GetType().GetMethod("CreateDataBase").Invoke(Nothing, New Object() {Utility.Current.MapPath("~/App_Data/dalvitix.db")})
 
 					'初始化数据库,
-					Container.Initialize()
-					Container.GetType.GetMethod("InitializeDB").Invoke(Container, New Object(4) {sitename, "Hello Dalvitix.", blogaccount, blogpassword, ""})
-					Container.Terminate()
-					Container.Dispose()
-					Container = Nothing
+					newContainer.Initialize()
+					newContainer.GetType.GetMethod("InitializeDB").Invoke(newContainer, New Object() {sitename, "Hello Dalvitix.", blogaccount, blogpassword, ""})
+					newContainer.Terminate()
+					newContainer.Dispose()
+					newContainer = Nothing
 
 					System_Initialize()
 					MakeRewriteFile()
 					System_Terminate()
 					'写入静态文本
-					admin_error.SetAttribute("blog", Install)
+					admin_error.SetAttribute("blog", installBlog)
 
 					'返回页面
 					context.Response.Write(admin_error.ToString())
@@ -96,27 +96,27 @@ Namespace Admin
 
 			
 
-			Install.Add("error", "<b>欢迎使用Dutory!</b><br/><span class='note'>请设置用户帐号,密码和网站名称.</span></p>")
+			installBlog.Add("error", "<b>欢迎使用Dutory!</b><br/><span class='note'>请设置用户帐号,密码和网站名称.</span></p>")
 			If String.IsNullOrEmpty(tips) = False Then
-				Install("error") &= "<div class='tip'><div class='warntip'>" & tips & "</div></div>"
+				installBlog("error") &= "<div class='tip'><div class='warntip'>" & tips & "</div></div>"
 			End If
 
-			Install("error") &= "<p>网站名称:<br/>"
-			Install("error") &= "<input class='input' name='sitename' type='text' value='" & HttpUtility.HtmlEncode(sitename) & "' style='width:320px;' />"
-			Install("error") &= "</p>"
+			installBlog("error") &= "<p>网站名称:<br/>"
+			installBlog("error") &= "<input class='input' name='sitename' type='text' value='" & HttpUtility.HtmlEncode(sitename) & "' style='width:320px;' />"
+			installBlog("error") &= "</p>"
 
-			Install("error") &= "<p>用户帐号:<span class='note'>(4-20位的字母或数字或'.'的组合)</span><br/>"
-			Install("error") &= "<input class='input'  name='username' type='text' value='" & HttpUtility.HtmlEncode(blogaccount) & "' style='width:320px;' />"
-			Install("error") &= "</p>"
+			installBlog("error") &= "<p>用户帐号:<span class='note'>(4-20位的字母或数字或'.'的组合)</span><br/>"
+			installBlog("error") &= "<input class='input'  name='username' type='text' value='" & HttpUtility.HtmlEncode(blogaccount) & "' style='width:320px;' />"
+			installBlog("error") &= "</p>"
 
-			Install("error") &= "<p>密码:<span class='note'>(6-20位的字母或数字的组合,不区分大小写)</span><br/>"
-			Install("error") &= "<input class='input'  name='userpassword' type='password' value='" & blogpassword & "' style='width:320px;' />"
-			Install("error") &= "</p>"
+			installBlog("error") &= "<p>密码:<span class='note'>(6-20位的字母或数字的组合,不区分大小写)</span><br/>"
+			installBlog("error") &= "<input class='input'  name='userpassword' type='password' value='" & blogpassword & "' style='width:320px;' />"
+			installBlog("error") &= "</p>"
 
-			Install("error") &= "<p style='text-align:right;width:90%;'><input type='submit' value='提交' />"
+			installBlog("error") &= "<p style='text-align:right;width:90%;'><input type='submit' value='提交' />"
 
 			'写入静态文本
-			admin_error.SetAttribute("blog", Install)
+			admin_error.SetAttribute("blog", installBlog)
 
 			'返回页面
 			context.Response.Write(admin_error.ToString())

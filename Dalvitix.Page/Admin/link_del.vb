@@ -14,7 +14,7 @@ Namespace Admin
 				linkid.Add(CInt(context.Request.QueryString("id")))
 			End If
 			If IsNothing(context.Request.Form.GetValues("check")) = False Then
-				For Each CheckValue As String In context.Request.Form("check").Split(Char.Parse(","))
+				For Each CheckValue As String In context.Request.Form("check").Split(","c)
 					linkid.Add(CInt(CheckValue))
 				Next
 			End If

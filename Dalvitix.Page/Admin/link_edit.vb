@@ -11,7 +11,7 @@ Namespace Admin
 			CompressionPage()
 			CheckLogin(True)
 
-			Dim Ajax As New Dictionary(Of String, Object)
+			Dim linkData As New Dictionary(Of String, Object)
 			Dim oLink As Link
 			Dim optionmodule As String = String.Empty
 			If IsNothing(context.Request.QueryString.GetValues("id")) = False Then
@@ -33,20 +33,20 @@ Namespace Admin
 			End If
 
 			For Each oModule As [Module] In Container.Modules()
-				If oModule.Type = ModuleType.Module_Link And oModule.IsAuto = False Then
+				If oModule.Type = ModuleType.List And oModule.IsAuto = False Then
 					optionmodule &= "<option value='" & oModule.GUID.ToString() & "' " & IIf(oModule.GUID = oLink.ModuleGUID, "selected='selected'", "") & ">" & oModule.Name & "</option>"
 				End If
 			Next
 
-			Ajax.Add("id", oLink.ID.ToString)
-			Ajax.Add("name", Functions.Current.XmlEncode(oLink.Name))
-			Ajax.Add("intro", Functions.Current.XmlEncode(oLink.Intro))
-			Ajax.Add("image", Functions.Current.XmlEncode(oLink.Image))
-			Ajax.Add("href", Functions.Current.XmlEncode(oLink.Href))
-			Ajax.Add("order", oLink.Order)
-			Ajax.Add("iswidget", oLink.IsWidget)
-			Ajax.Add("ishidden", oLink.IsHidden)
-			Ajax.Add("optionmodule", optionmodule)
+			linkData.Add("id", oLink.ID.ToString)
+			linkData.Add("name", Functions.Current.XmlEncode(oLink.Name))
+			linkData.Add("intro", Functions.Current.XmlEncode(oLink.Intro))
+			linkData.Add("image", Functions.Current.XmlEncode(oLink.Image))
+			linkData.Add("href", Functions.Current.XmlEncode(oLink.Href))
+			linkData.Add("order", oLink.Order)
+			linkData.Add("iswidget", oLink.IsWidget)
+			linkData.Add("ishidden", oLink.IsHidden)
+			linkData.Add("optionmodule", optionmodule)
 
 			Dim optiontarget As String = String.Empty
 			Dim targets() As String = New String() {"", "_blank", "_self", "_top", "_parent"}
@@ -59,7 +59,7 @@ Namespace Admin
 			Next
 
 			linkEditTemplate.SetAttribute("optiontarget", optiontarget)
-			linkEditTemplate.SetAttribute("link", Ajax)
+			linkEditTemplate.SetAttribute("link", linkData)
 			linkEditTemplate.SetAttribute("admin", Admin)
 			linkEditTemplate.SetAttribute("blog", Blog)
 			linkEditTemplate.SetAttribute("container", Container)

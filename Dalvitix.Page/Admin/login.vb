@@ -19,16 +19,16 @@ Namespace Admin
 			context.Response.Cache.SetCacheability(HttpCacheability.NoCache)
 
 			' 失败次数过多则锁定帐号
-			Dim aLoginError As Dictionary(Of Guid, Integer) = Nothing
+			Dim loginErrors As Dictionary(Of Guid, Integer) = Nothing
 			If IsNothing(Container.LoadCache("LoginError")) Then
-				aLoginError = New Dictionary(Of Guid, Integer)
+				loginErrors = New Dictionary(Of Guid, Integer)
 			Else
-				aLoginError = Container.LoadCache("LoginError")
+				loginErrors = Container.LoadCache("LoginError")
 				Dim username As String = Trim(context.Request.Form.Get("username"))
 				If IsNothing(Container.Users(username)) = False Then
-					If aLoginError.ContainsKey(Container.Users(username).GUID) Then
-						Dim number As Integer = aLoginError(Container.Users(username).GUID) + 1
-						If number > 100 Then
+					If loginErrors.ContainsKey(Container.Users(username).GUID) Then
+						Dim failCount As Integer = loginErrors(Container.Users(username).GUID) + 1
+						If failCount > 100 Then
 							ShowError("密码输入次数太多,帐号已锁定.")
 						End If
 					End If
@@ -54,14 +54,14 @@ Namespace Admin
 					'失败处理 ----
 					Dim username As String = Trim(context.Request.Form.Get("username"))
 					If IsNothing(Container.Users(username)) = False Then
-						If aLoginError.ContainsKey(Container.Users(username).GUID) Then
-							Dim number As Integer = aLoginError(Container.Users(username).GUID) + 1
-							aLoginError(Container.Users(username).GUID) = number
+						If loginErrors.ContainsKey(Container.Users(username).GUID) Then
+							Dim failCount As Integer = loginErrors(Container.Users(username).GUID) + 1
+							loginErrors(Container.Users(username).GUID) = failCount
 						Else
-							aLoginError.Add(Container.Users(username).GUID, 1)
+							loginErrors.Add(Container.Users(username).GUID, 1)
 						End If
 					End If
-					Container.SaveCache("LoginError", aLoginError)
+					Container.SaveCache("LoginError", loginErrors)
 					'失败处理 ----
 					context.Response.SetCookie(New HttpCookie("username"))
 					context.Response.SetCookie(New HttpCookie("password"))

@@ -51,15 +51,15 @@ Public Class Module_Edit
 		' theme has sidebars (at most five). An option is preselected when its bit is set in
 		' Widget. For example, Widget = 5 preselects 侧栏 and 侧栏3.
 		If Container.Theme.WidgetsCount >= 1 Then _
-				optionwidget += "<option value='1' " & IIf((Not md.Widget And 1) = 0, "selected='selected'", "") & ">侧栏</option>"
+				optionwidget += "<option value='1' " & IIf((Not md.Widget And ModuleWidget.Widget) = 0, "selected='selected'", "") & ">侧栏</option>"
 		If Container.Theme.WidgetsCount >= 2 Then _
-				optionwidget += "<option value='2' " & IIf((Not md.Widget And 2) = 0, "selected='selected'", "") & ">侧栏2</option>"
+				optionwidget += "<option value='2' " & IIf((Not md.Widget And ModuleWidget.Widget2) = 0, "selected='selected'", "") & ">侧栏2</option>"
 		If Container.Theme.WidgetsCount >= 3 Then _
-				optionwidget += "<option value='4' " & IIf((Not md.Widget And 4) = 0, "selected='selected'", "") & ">侧栏3</option>"
+				optionwidget += "<option value='4' " & IIf((Not md.Widget And ModuleWidget.Widget3) = 0, "selected='selected'", "") & ">侧栏3</option>"
 		If Container.Theme.WidgetsCount >= 4 Then _
-				optionwidget += "<option value='8' " & IIf((Not md.Widget And 8) = 0, "selected='selected'", "") & ">侧栏4</option>"
+				optionwidget += "<option value='8' " & IIf((Not md.Widget And ModuleWidget.Widget4) = 0, "selected='selected'", "") & ">侧栏4</option>"
 		If Container.Theme.WidgetsCount >= 5 Then _
-				optionwidget += "<option value='16' " & IIf((Not md.Widget And 16) = 0, "selected='selected'", "") & ">侧栏5</option>"
+				optionwidget += "<option value='16' " & IIf((Not md.Widget And ModuleWidget.Widget5) = 0, "selected='selected'", "") & ">侧栏5</option>"
 
 		' Text fields are XML-encoded before reaching the template. Flags and numbers are passed
 		' as they are.
@@ -79,7 +79,7 @@ Public Class Module_Edit
 		model.Add("optionwidget", optionwidget)
 		model.Add("iswidget", iswidget)
 		model.Add("widget", Container.Theme.WidgetsCount)
-		model.Add("widgetone", IIf(Me.Container.Theme.WidgetsCount <= 1, True, False))
+		model.Add("widgetone", Me.Container.Theme.WidgetsCount <= 1)
 
 		md.GetLinks(True)
 

@@ -53,7 +53,7 @@ Public Class Module_List
 
 				' 0 shows 未指定 and 1 shows 侧栏. Any other value appends the raw flag sum, so 6 shows
 				' 侧栏6.
-				m.Add("widget", IIf(md.Widget = Nothing, "未指定", "侧栏" & IIf(md.Widget = 1, "", md.Widget.ToString)))
+				m.Add("widget", IIf(md.Widget = Nothing, "未指定", "侧栏" & IIf(md.Widget = ModuleWidget.Widget, "", md.Widget.ToString)))
 				modules.Add(m)
 
 				odd = Not odd

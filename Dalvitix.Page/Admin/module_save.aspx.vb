@@ -49,14 +49,14 @@ Public Class Module_Save
             ' the module itself keeps its name.
             If .List(New String() {"IdName"}, New Object() {String.Copy(md.IdName)}) Then
                 '查找是否此英文名的模块，如果有，则更名
-                Dim flag As Boolean = False
+                Dim idNameTaken As Boolean = False
                 For Each m As [Module] In mdlist.Items
                     If m.ID <> md.ID Then
-                        flag = True
+                        idNameTaken = True
                         Exit For
                     End If
                 Next
-                If flag Then md.IdName = "m" & Functions.Current.GetRndName
+                If idNameTaken Then md.IdName = "m" & Functions.Current.GetRndName
             End If
         End With
 

@@ -16,7 +16,7 @@ Public Class Page_Del
 		If Not IsNothing(context.Request.QueryString.GetValues("id")) Then ids.Add(context.Request.QueryString("id"))
 
 		If Not IsNothing(context.Request.Form.GetValues("check")) Then
-			For Each id As String In context.Request.Form("check").Split(Char.Parse(","))
+			For Each id As String In context.Request.Form("check").Split(","c)
 				ids.Add(id)
 			Next
 		End If

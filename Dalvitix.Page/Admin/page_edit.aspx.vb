@@ -12,16 +12,16 @@ Public Class Page_Edit
 
 		Call CheckLogin(True)
 
-		Dim pl As Dalvitix.Core.Page
+		Dim page As Dalvitix.Core.Page
 		Dim model = New Dictionary(Of String, Object)
 
 		' Editing an existing page highlights no menu item. A new page highlights the page-edit
 		' entry.
 		If Not IsNothing(context.Request.QueryString.GetValues("id")) Then
-			pl = Me.Container.GetPageList.Load(context.Request.QueryString("id"))
+			page = Me.Container.GetPageList.Load(context.Request.QueryString("id"))
 			Call LoadMenu("content", "")
 		Else
-			pl = Me.Container.NewPage
+			page = Me.Container.NewPage
 			Call LoadMenu("content", "content_page_edit")
 		End If
 
@@ -31,22 +31,22 @@ Public Class Page_Edit
 		' case-sensitive.
 		For Each pt As String In My.Computer.FileSystem.GetFiles(Me.Container.MapPath("~/themes/" & Me.Container.Config("SITE_THEME").Value & "/template/"))
 			Dim fi = My.Computer.FileSystem.GetFileInfo(pt)
-			If String.Compare(fi.Name.Replace(fi.Extension, ""), pl.Template) = 0 Then
+			If String.Compare(fi.Name.Replace(fi.Extension, ""), page.Template) = 0 Then
 				optiontemplate += "<option selected=""selected"">" & fi.Name.Replace(fi.Extension, "") & "</option>"
 			Else
 				optiontemplate += "<option>" & fi.Name.Replace(fi.Extension, "") & "</option>"
 			End If
 		Next
 
-		model.Add("id", Functions.Current.XmlEncode(pl.ID.ToString))
-		model.Add("content", Functions.Current.XmlEncode(pl.Content))
-		model.Add("title", Functions.Current.XmlEncode(pl.Name))
+		model.Add("id", Functions.Current.XmlEncode(page.ID.ToString))
+		model.Add("content", Functions.Current.XmlEncode(page.Content))
+		model.Add("title", Functions.Current.XmlEncode(page.Name))
 		' Date and time use the short-date "d" and long-time "T" formats of the current culture.
-		model.Add("date", Functions.Current.XmlEncode(pl.CreateTime.ToString("d")))
-		model.Add("time", Functions.Current.XmlEncode(pl.CreateTime.ToString("T")))
-		model.Add("slugname", Functions.Current.XmlEncode(pl.SlugName))
-		model.Add("isclose", pl.IsClose)
-		model.Add("status", pl.Status)
+		model.Add("date", Functions.Current.XmlEncode(page.CreateTime.ToString("d")))
+		model.Add("time", Functions.Current.XmlEncode(page.CreateTime.ToString("T")))
+		model.Add("slugname", Functions.Current.XmlEncode(page.SlugName))
+		model.Add("isclose", page.IsClose)
+		model.Add("status", page.Status)
 		model.Add("optiontemplate", optiontemplate)
 
 		Dim t As StringTemplate = Me.AdminSTG.GetTemplateDefinition("admin_page_edit")

@@ -9,40 +9,40 @@ Public Class Page_Save
 
         Call Me.System_Initialize()
         Call Me.CheckLogin(True)
-        Dim obj As Dalvitix.Core.Page
+        Dim page As Dalvitix.Core.Page
         ' A missing or empty "id" converts to 0 here, so a form with no id creates a new page
         ' instead of loading one.
         If CInt(context.Request.Form("id")) = 0 Then
-            obj = Me.Container.NewPage()
+            page = Me.Container.NewPage()
         Else
-            obj = Me.Container.GetPageList().Load(CInt(context.Request.Form("id")))
+            page = Me.Container.GetPageList().Load(CInt(context.Request.Form("id")))
 
         End If
 
-        If Not IsNothing(context.Request.Form.GetValues("title")) Then obj.Name = Trim(context.Request.Form("title"))
-        If Not IsNothing(context.Request.Form.GetValues("content")) Then obj.Content = context.Request.Form("content")
-        If Not IsNothing(context.Request.Form.GetValues("slugname")) Then obj.SlugName = Trim(context.Request.Form("slugname"))
-        If Not IsNothing(context.Request.Form.GetValues("template")) Then obj.Template = Trim(context.Request.Form("template"))
+        If Not IsNothing(context.Request.Form.GetValues("title")) Then page.Name = Trim(context.Request.Form("title"))
+        If Not IsNothing(context.Request.Form.GetValues("content")) Then page.Content = context.Request.Form("content")
+        If Not IsNothing(context.Request.Form.GetValues("slugname")) Then page.SlugName = Trim(context.Request.Form("slugname"))
+        If Not IsNothing(context.Request.Form.GetValues("template")) Then page.Template = Trim(context.Request.Form("template"))
         ' Enum.Parse accepts either a member name or its numeric value; any other text throws
         ' before anything is saved.
-        If Not IsNothing(context.Request.Form.GetValues("status")) Then obj.Status = DirectCast([Enum].Parse(GetType(Dalvitix.Core.PostStatus), context.Request.Form("status")), Dalvitix.Core.PostStatus)
+        If Not IsNothing(context.Request.Form.GetValues("status")) Then page.Status = DirectCast([Enum].Parse(GetType(Dalvitix.Core.PostStatus), context.Request.Form("status")), Dalvitix.Core.PostStatus)
         ' An unchecked checkbox is not posted at all, so the field's absence is what clears
         ' IsClose.
         If Not IsNothing(context.Request.Form.GetValues("isclose")) Then
-            obj.IsClose = True
+            page.IsClose = True
         Else
-            obj.IsClose = False
+            page.IsClose = False
         End If
         Dim dt As DateTime
         ' Date and time fields are joined into one string; if the date is absent or the pair will
         ' not parse, CreateTime keeps its previous value.
-        If (Not IsNothing(context.Request.Form.GetValues("date"))) AndAlso DateTime.TryParse(context.Request.Form("date") + " " + context.Request.Form("time"), dt) Then obj.CreateTime = dt
-        obj.ModifiTime = DateTime.Now()
+        If (Not IsNothing(context.Request.Form.GetValues("date"))) AndAlso DateTime.TryParse(context.Request.Form("date") + " " + context.Request.Form("time"), dt) Then page.CreateTime = dt
+        page.ModifiTime = DateTime.Now()
 
-        Call Me.SavePages(obj)
+        Call Me.SavePages(page)
         Call Me.MakeRewriteFile()
 
-        If obj.Status = Dalvitix.Core.PostStatus.Published Then
+        If page.Status = Dalvitix.Core.PostStatus.[Public] Then
             context.Session("succeedtip") = "页面发布成功"
         Else
             context.Session("succeedtip") = "页面保存成功"

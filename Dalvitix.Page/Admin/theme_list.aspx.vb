@@ -26,16 +26,16 @@ Public Class Theme_List
 
         Admin("title") = "主题管理"
 
-        Dim temp As New Dictionary(Of String, Theme)
+        Dim themesBySlug As New Dictionary(Of String, Theme)
 
-        For Each tmpFileName As String In My.Computer.FileSystem.GetDirectories(Container.MapPath("~\themes"))
+        For Each themeDirectory As String In My.Computer.FileSystem.GetDirectories(Container.MapPath("~\themes"))
             Dim _theme As Theme = New Theme(Container)
 
-            _theme.Load(My.Computer.FileSystem.GetDirectoryInfo(tmpFileName))
-            temp.Add(_theme.SlugName, _theme)
+            _theme.Load(My.Computer.FileSystem.GetDirectoryInfo(themeDirectory))
+            themesBySlug.Add(_theme.SlugName, _theme)
         Next
 
-        For Each _theme As Theme In temp.Values
+        For Each _theme As Theme In themesBySlug.Values
             Dim _now As Dictionary(Of String, Object)
             _now = New Dictionary(Of String, Object)
             _now.Add("url", _theme.Url.XmlEncode)

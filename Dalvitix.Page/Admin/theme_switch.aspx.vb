@@ -9,7 +9,6 @@ Public Class Theme_Switch
 
         Me.CheckLogin(True)
         If IsNothing(context.Request.QueryString.GetValues("id")) = False Then
-            Dim _theme As Theme = New Theme(Container)
             If My.Computer.FileSystem.DirectoryExists(Container.MapPath("~/themes/" & context.Request.QueryString("id"))) = True Then
                 Dim _site As Site = Container.Site
                 _site.SetConfig("SITE_THEME", context.Request.QueryString("id"))

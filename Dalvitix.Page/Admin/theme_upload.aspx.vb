@@ -11,7 +11,7 @@ Public Class Theme_Upload
         Me.CheckLogin(True)
 
         Dim _theme As Theme = New Theme(Container)
-        Dim _themeTmp As Theme = New Theme(Container)
+        Dim _existingTheme As Theme = New Theme(Container)
         Dim _installed As Boolean = False
         If IsNothing(context.Request.QueryString("confirm")) = False Then
 
@@ -20,16 +20,16 @@ Public Class Theme_Upload
 
         Else
             If _theme.Load(context.Request.Files.Item("dti").InputStream, False) Then
-                If _themeTmp.Load(My.Computer.FileSystem.GetDirectoryInfo(Container.MapPath("~\themes\") & _theme.SlugName)) = True Then
+                If _existingTheme.Load(My.Computer.FileSystem.GetDirectoryInfo(Container.MapPath("~\themes\") & _theme.SlugName)) = True Then
                     If IsNothing(context.Request.QueryString.GetValues("confirm")) = True Then
-                        Dim tmp As IO.Stream = context.Request.Files.Item("dti").InputStream
-                        Dim contentLength As Integer = tmp.Length
+                        Dim uploadStream As IO.Stream = context.Request.Files.Item("dti").InputStream
+                        Dim contentLength As Integer = uploadStream.Length
                         Dim _bytes As Byte()
 
-                        tmp.Seek(0, IO.SeekOrigin.Begin)
+                        uploadStream.Seek(0, IO.SeekOrigin.Begin)
 
                         ReDim _bytes(contentLength - 1)
-                        tmp.Read(_bytes, 0, contentLength)
+                        uploadStream.Read(_bytes, 0, contentLength)
                         context.Session.Add("dti", _bytes)
                         context.Response.Write("主题已存在,是否要覆盖?")
                         Me.ShowError("主题已存在,是否要覆盖?<p><a href=""?confirm=ok"">我知道了</a></p>")

@@ -25,7 +25,6 @@ Public Class Theme_Widget
         Admin("title") = "配置主题侧栏"
 
         Dim _theme As Theme = New Theme(Container)
-        Dim now As New Dictionary(Of String, Object)
 
         _theme.Load(My.Computer.FileSystem.GetDirectoryInfo(Container.MapPath("~\themes\") & context.Request.QueryString("id")))
         _theme.GetTemplates()

@@ -15,14 +15,12 @@ Public Class Upload_Del
         End If
 
         If IsNothing(context.Request.Form.GetValues("check")) = False Then
-            For Each one As String In context.Request.Form("check").Split(Char.Parse(","))
+            For Each one As String In context.Request.Form("check").Split(","c)
                 uploads.Add(Container.GetUploadList.Load(one))
             Next
         End If
         ' Ids that no longer load, as after a second click, are skipped.
         uploads.RemoveAll(Function(one) IsNothing(one))
-
-        Dim _posts As New Dictionary(Of Guid, Post)
 
         '组合所有的图片找到它们所属的相册
         Dim images As New List(Of Upload)

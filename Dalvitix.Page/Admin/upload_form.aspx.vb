@@ -37,8 +37,7 @@ Public Class Upload_Form
                     lastID = CType(context.Session("lastupload"), Guid)
                 End If
 
-                Dim tmpUpload As Upload = Nothing
-                tmpUpload = Container.GetUploadList.Load(lastID)
+                Dim tmpUpload As Upload = Container.GetUploadList.Load(lastID)
                 If IsNothing(tmpUpload) = False Then
                     tpl.SetAttribute("islastupload", True)
                     Dim now As New Dictionary(Of String, Object)
@@ -70,14 +69,14 @@ Public Class Upload_Form
                 tpl.SetAttribute("islist", True)
                 Dim posts As New List(Of Dictionary(Of String, Object))
                 Dim settings As New Dictionary(Of String, Object)
-                Dim List As UploadList = Container.GetUploadList
+                Dim pagedUploads As UploadList = Container.GetUploadList
                 settings.Add("Page", context.Request.QueryString("page"))
                 settings.Add("PageSize", 10)
                 settings.Add("IsThumb", False)
                 settings.Add("UrlRegex", "{%HostDirectory%}admin/upload_form.aspx?view=list&amp;page={%Page%}")
-                If List.List(settings) Then
+                If pagedUploads.List(settings) Then
                     Dim odd As Boolean = False
-                    For Each tmpUpload As Upload In List.Items
+                    For Each tmpUpload As Upload In pagedUploads.Items
                         Dim now As New Dictionary(Of String, Object)
                         now.Add("id", tmpUpload.ID)
                         now.Add("odd", odd)
@@ -100,20 +99,20 @@ Public Class Upload_Form
                     Next
                     tpl.SetAttribute("posts", posts)
                 End If
-                tpl.SetAttribute("pagebar", List.PageBar)
+                tpl.SetAttribute("pagebar", pagedUploads.PageBar)
             Case "gallery"
                 Me.Admin("title") = "查看所有的图片"
                 tpl.SetAttribute("isgallery", True)
                 Dim uploads As New List(Of Dictionary(Of String, Object))
                 Dim settings As New Dictionary(Of String, Object)
-                Dim List As UploadList = Container.GetUploadList
+                Dim pagedUploads As UploadList = Container.GetUploadList
                 settings.Add("Page", context.Request.QueryString("page"))
                 settings.Add("PageSize", 10)
                 settings.Add("IsThumb", True)
                 settings.Add("UrlRegex", "{%HostDirectory%}admin/upload_form.aspx?view=gallery&amp;page={%Page%}")
-                If List.List(settings) Then
+                If pagedUploads.List(settings) Then
                     Dim odd As Boolean = False
-                    For Each tmpUpload As Upload In List.Items
+                    For Each tmpUpload As Upload In pagedUploads.Items
                         Dim now As New Dictionary(Of String, Object)
                         now.Add("id", tmpUpload.ID)
                         now.Add("odd", odd)
@@ -136,7 +135,7 @@ Public Class Upload_Form
                     Next
                     tpl.SetAttribute("uploads", uploads)
                 End If
-                tpl.SetAttribute("pagebar", List.PageBar)
+                tpl.SetAttribute("pagebar", pagedUploads.PageBar)
             Case "html"
                 Me.Admin("title") = "插入HTML代码"
                 tpl.SetAttribute("ishtml", True)

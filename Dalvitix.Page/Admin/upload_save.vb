@@ -16,44 +16,44 @@ Public Class Upload_Save
         If Not IsNothing(context.Request.Form.GetValues("upload_info_id")) Then
 
             Dim u As Upload = Container.GetUploadList.Load(CInt(context.Request.Form("upload_info_id")))
-            Dim p As Upload = Nothing
-            Dim t As Upload = Nothing
+            Dim parentUpload As Upload = Nothing
+            Dim thumbUpload As Upload = Nothing
 
             If u.ParentGUID <> Guid.Empty Then
-                p = Container.GetUploadList.Load(u.ParentGUID)
+                parentUpload = Container.GetUploadList.Load(u.ParentGUID)
             End If
 
             If u.ThumbGUID <> Guid.Empty Then
-                t = Container.GetUploadList.Load(u.ThumbGUID)
+                thumbUpload = Container.GetUploadList.Load(u.ThumbGUID)
             End If
 
 
             If Not IsNothing(context.Request.Form.GetValues("upload_info_name")) Then
                 u.Name = Trim(context.Request.Form("upload_info_name"))
-                If Not IsNothing(p) Then
-                    p.Name = Trim(context.Request.Form("upload_info_name"))
+                If Not IsNothing(parentUpload) Then
+                    parentUpload.Name = Trim(context.Request.Form("upload_info_name"))
                 End If
-                If Not IsNothing(t) Then
-                    t.Name = Trim(context.Request.Form("upload_info_name"))
+                If Not IsNothing(thumbUpload) Then
+                    thumbUpload.Name = Trim(context.Request.Form("upload_info_name"))
                 End If
             End If
 
             If Not IsNothing(context.Request.Form.GetValues("upload_info_intro")) Then
                 u.Intro = Trim(context.Request.Form("upload_info_intro"))
-                If Not IsNothing(p) Then
-                    p.Intro = Trim(context.Request.Form("upload_info_intro"))
+                If Not IsNothing(parentUpload) Then
+                    parentUpload.Intro = Trim(context.Request.Form("upload_info_intro"))
                 End If
-                If Not IsNothing(t) Then
-                    t.Intro = Trim(context.Request.Form("upload_info_intro"))
+                If Not IsNothing(thumbUpload) Then
+                    thumbUpload.Intro = Trim(context.Request.Form("upload_info_intro"))
                 End If
             End If
 
             Container.GetUploadList.Update(u.GUID, u)
-            If Not IsNothing(p) Then
-                Container.GetUploadList.Update(p.GUID, p)
+            If Not IsNothing(parentUpload) Then
+                Container.GetUploadList.Update(parentUpload.GUID, parentUpload)
             End If
-            If Not IsNothing(t) Then
-                Container.GetUploadList.Update(t.GUID, t)
+            If Not IsNothing(thumbUpload) Then
+                Container.GetUploadList.Update(thumbUpload.GUID, thumbUpload)
             End If
         End If
 

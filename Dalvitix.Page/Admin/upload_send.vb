@@ -30,16 +30,16 @@ Public Class Upload_Send
         u.SaveFile(context.Request.Files(0).InputStream)
 
         '自动插入图库
-        Dim link As String = String.Empty
+        Dim galleryGuid As String = String.Empty
         If Not IsNothing(context.Request.Form.GetValues("id")) Then
             Dim g As Gallery = Container.GetGalleryList.Load(CInt(context.Request.Form("id")))
             If Not IsNothing(g) Then
-                link = g.GUID.ToString
+                galleryGuid = g.GUID.ToString
             End If
         End If
         '建立缩略图
         If u.Type = UploadType.Image Then
-            Dim uThumb As Upload = Me.CreateThumbnailImage(u, link)
+            Dim uThumb As Upload = Me.CreateThumbnailImage(u, galleryGuid)
             If Not IsNothing(uThumb) Then
                 u.ThumbGUID = uThumb.GUID
             End If

@@ -125,17 +125,14 @@ Public MustInherit Class BasePage
     End Sub
 
     Friend Overridable Function LoadStringTemplateWithResource(ByVal name As String) As String
-        Dim ResourceSTG As ResourceManager
-        ResourceSTG = New ResourceManager("Dalvitix.Core.Resource", System.Reflection.Assembly.Load("Dalvitix.Core"))
-        Return ResourceSTG.GetString(name)
+        Dim resources As ResourceManager
+        resources = New ResourceManager("Dalvitix.Core.Resource", System.Reflection.Assembly.Load("Dalvitix.Core"))
+        Return resources.GetString(name)
     End Function
 
     Public Overridable Function RespondError(ByVal faultCode As String, ByVal faultString As String) As String
         Dim Result As String
-        Dim Template As String = ""
-        Result = ""
-        Template = "<?xml version=""1.0"" encoding=""UTF-8""?><methodResponse><fault><value><struct><member><name>faultCode</name><value><int>$1</int></value></member><member><name>faultString</name><value><string>$2</string></value></member></struct></value></fault></methodResponse>"
-        Result = Template
+        Result = "<?xml version=""1.0"" encoding=""UTF-8""?><methodResponse><fault><value><struct><member><name>faultCode</name><value><int>$1</int></value></member><member><name>faultString</name><value><string>$2</string></value></member></struct></value></fault></methodResponse>"
         Result = Replace(Result, "$1", Functions.Current.XmlEncode(faultCode))
         Result = Replace(Result, "$2", Functions.Current.XmlEncode(faultString))
         Return Result
@@ -200,19 +197,19 @@ Public MustInherit Class BasePage
 
         For Each Mod_Item In Modules.Values
             If Not Mod_Item.IsHidden Then
-                If (Not Mod_Item.Widget And 1) = 0 Then
+                If (Not Mod_Item.Widget And ModuleWidget.Widget) = 0 Then
                     W1Modules.Add(Mod_Item.IdName, Mod_Item)
                 End If
-                If (Not Mod_Item.Widget And 2) = 0 Then
+                If (Not Mod_Item.Widget And ModuleWidget.Widget2) = 0 Then
                     W2Modules.Add(Mod_Item.IdName, Mod_Item)
                 End If
-                If (Not Mod_Item.Widget And 4) = 0 Then
+                If (Not Mod_Item.Widget And ModuleWidget.Widget3) = 0 Then
                     W3Modules.Add(Mod_Item.IdName, Mod_Item)
                 End If
-                If (Not Mod_Item.Widget And 8) = 0 Then
+                If (Not Mod_Item.Widget And ModuleWidget.Widget4) = 0 Then
                     W4Modules.Add(Mod_Item.IdName, Mod_Item)
                 End If
-                If (Not Mod_Item.Widget And 16) = 0 Then
+                If (Not Mod_Item.Widget And ModuleWidget.Widget5) = 0 Then
                     W5Modules.Add(Mod_Item.IdName, Mod_Item)
                 End If
             End If
@@ -232,18 +229,18 @@ Public MustInherit Class BasePage
     ''' <param name="month">月份</param>
     ''' <returns>月历的Html</returns>
     Public Overridable Function MakeCalendar(ByVal year As Integer, ByVal month As Integer) As String
-        Dim days As ArticleList
+        Dim monthArticles As ArticleList
         Dim daysgroup As List(Of String)
-        Dim Currentdetetime, nextdate, predate, maxdate As Date
+        Dim firstDate, nextdate, predate, maxdate As Date
         Dim DayArchive As Dictionary(Of Integer, String)
         Dim firstdayofweek As Integer
 
         Dim html As String = String.Empty
         html &= "<table width=""100%"" style=""text-align:center;"" id=""wp-calendar"" summary=""Calendar"">"
         '第一行添加年和月
-        Currentdetetime = Date.Parse(year.ToString & "-" & month.ToString & "-01")
+        firstDate = Date.Parse(year.ToString & "-" & month.ToString & "-01")
         maxdate = Date.Parse(year.ToString & "-" & month.ToString & "-" & Date.DaysInMonth(year, month).ToString)
-        predate = Currentdetetime.AddDays(-1)
+        predate = firstDate.AddDays(-1)
         nextdate = maxdate.AddDays(1)
         Dim PreDateSplitConfig As ItemConfig(Of Item) = Container.ActionSplitConfig.Clone
         PreDateSplitConfig.Item("{%SiteName%}").Value = Container.Site.Name
@@ -278,14 +275,14 @@ Public MustInherit Class BasePage
 
 
         DayArchive = New Dictionary(Of Integer, String)
-        days = Container.GetArticleList
+        monthArticles = Container.GetArticleList
         Dim Log As Article
-        If days.List(New String() {"DateBetween", "DateAnd"}, New Object() {Date.Parse(year.ToString & "-" & month.ToString & "-01"), Date.Parse(year.ToString & "-" & month.ToString & "-" & Date.DaysInMonth(year, month).ToString).AddDays(1)}) Then
-            For Each Log In days.Items
+        If monthArticles.List(New String() {"DateBetween", "DateAnd"}, New Object() {Date.Parse(year.ToString & "-" & month.ToString & "-01"), Date.Parse(year.ToString & "-" & month.ToString & "-" & Date.DaysInMonth(year, month).ToString).AddDays(1)}) Then
+            For Each Log In monthArticles.Items
                 Dim Timeblock As Date
                 Timeblock = Date.Parse(Log.CreateTime.Year.ToString & "-" & Log.CreateTime.Month.ToString & "-" & Log.CreateTime.Day.ToString)
-                Dim i As Integer
-                i = Log.CreateTime.Day
+                Dim day As Integer
+                day = Log.CreateTime.Day
                 Dim BlockSplitConfig As ItemConfig(Of Item) = Container.ActionSplitConfig.Clone
                 BlockSplitConfig.Item("{%SiteName%}").Value = Container.Site.Name
                 BlockSplitConfig.Item("{%Year%}").Value = Log.CreateTime.Year.ToString
@@ -294,8 +291,8 @@ Public MustInherit Class BasePage
                 BlockSplitConfig.Item("{%HostDirectory%}").Value = Container.Site.Host
 
                 Dim daysurl As String = Functions.Current.GetUrlbyRegex(Container.ActionConfig.Item("blog_yearmonthday").Value, BlockSplitConfig)
-                If Not DayArchive.ContainsKey(i) Then
-                    DayArchive.Add(i, daysurl)
+                If Not DayArchive.ContainsKey(day) Then
+                    DayArchive.Add(day, daysurl)
                 End If
             Next
         End If
@@ -311,18 +308,18 @@ Public MustInherit Class BasePage
             daysgroup.Add("<td class=""pad"">&nbsp;</td>")
         Next
         '填充数字
-        Dim i1 As Integer
-        For i1 = 1 To Date.DaysInMonth(year, month)
-            If DayArchive.ContainsKey(i1) Then
-                daysgroup.Add("<td><a href=""" & DayArchive(i1) & """>" & i1.ToString & "</a></td>")
+        Dim monthDay As Integer
+        For monthDay = 1 To Date.DaysInMonth(year, month)
+            If DayArchive.ContainsKey(monthDay) Then
+                daysgroup.Add("<td><a href=""" & DayArchive(monthDay) & """>" & monthDay.ToString & "</a></td>")
             Else
-                daysgroup.Add("<td>" & i1.ToString & "</td>")
+                daysgroup.Add("<td>" & monthDay.ToString & "</td>")
             End If
         Next
         '填充最后一天后的空格 
         Dim lastdaydate As Date
         lastdaydate = Date.Parse(year.ToString & "-" & month.ToString & "-" & Date.DaysInMonth(year, month).ToString)
-        For m As Integer = lastdaydate.DayOfWeek + 1 To 6 Step 1
+        For m As Integer = lastdaydate.DayOfWeek + 1 To 6
             daysgroup.Add("<td class=""pad"">&nbsp;</td>")
         Next
         html &= "<tr>"

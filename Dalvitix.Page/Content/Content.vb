@@ -35,15 +35,14 @@ Public Class Article_List
             QueryConditions.Add("Page", context.Request.QueryString("page"))
             QueryConditions.Add("PageSize", Container.Config("SITE_BLOG_LIST_COUNT").Value)
 
-            Dim date_current As Date, date_ymd As Date = Nothing, date_ym As Date = Nothing, date_y As Date = Nothing
+            Dim date_current As Date
             Dim title As String = String.Empty
             If Not IsNothing(context.Request.QueryString.GetValues("day")) Then '选定月
                 QueryConditions.Add("UrlRegex", Container.ActionConfig("blog_yearmonthday").Value)
                 ' This branch needs year, month and day, and a missing or invalid part makes the
                 ' parse throw. InvariantInfo keeps parsing independent of the server culture.
                 date_current = Date.Parse(context.Request.QueryString("year") & "-" & context.Request.QueryString("month") & "-" & context.Request.QueryString("day"), System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                date_ymd = date_current
-                QueryConditions.Add("DateYMD", date_ymd)
+                QueryConditions.Add("DateYMD", date_current)
                 title = date_current.ToString("yyyy/M/d", System.Globalization.DateTimeFormatInfo.InvariantInfo)
 
                 '加载日历
@@ -57,8 +56,7 @@ Public Class Article_List
             ElseIf Not IsNothing(context.Request.QueryString.GetValues("month")) Then '选定年
                 QueryConditions.Add("UrlRegex", Container.ActionConfig("blog_yearmonth").Value)
                 date_current = Date.Parse(context.Request.QueryString("year") & "-" & context.Request.QueryString("month"), System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                date_ym = date_current
-                QueryConditions.Add("DateYM", date_ym)
+                QueryConditions.Add("DateYM", date_current)
                 title = date_current.ToString("yyyy/M", System.Globalization.DateTimeFormatInfo.InvariantInfo)
 
                 '加载日历
@@ -72,8 +70,7 @@ Public Class Article_List
                 ' ParseExact with "yyyy" needs exactly four digits. The date falls on January 1,
                 ' so {%Month%} below becomes "01" and the calendar opens on month 1.
                 date_current = Date.ParseExact(context.Request.QueryString("year"), "yyyy", System.Globalization.DateTimeFormatInfo.InvariantInfo)
-                date_y = date_current
-                QueryConditions.Add("DateY", date_y)
+                QueryConditions.Add("DateY", date_current)
                 title = date_current.ToString("yyyy", System.Globalization.DateTimeFormatInfo.InvariantInfo)
 
                 '加载日历
@@ -106,7 +103,7 @@ Public Class Article_List
             QueryConditions.Add("Page", context.Request.QueryString("page"))
             QueryConditions.Add("PageSize", Container.Config("SITE_BLOG_LIST_COUNT").Value)
             QueryConditions.Add("UrlRegex", Container.ActionConfig("blog_catalog_list").Value)
-            QueryConditions.Add("CatalogGUID", CType(Container.Catalogs(CInt(context.Request.QueryString("catalogid"))), BaseCategory).GUID)
+            QueryConditions.Add("CatalogGUID", Container.Catalogs(CInt(context.Request.QueryString("catalogid"))).GUID)
 
             '地址解析
             PathRegexConfig("{%CategoryID%}").Value = CInt(context.Request.QueryString("catalogid")).ToString
@@ -115,10 +112,10 @@ Public Class Article_List
             Select Case context.Request.QueryString("page")
                 Case Container.ActionSplitConfig("{%Default%}").Value, "1"
                     '第一页
-                    Blog("title") = Blog.Item("name") & " &raquo; " & CType(Container.Catalogs(CInt(context.Request.QueryString("catalogid"))), BaseCategory).Name
+                    Blog("title") = Blog.Item("name") & " &raquo; " & Container.Catalogs(CInt(context.Request.QueryString("catalogid"))).Name
                 Case Else
                     '其它页
-                    Blog("title") = Blog.Item("name") & " &raquo; " & CType(Container.Catalogs(CInt(context.Request.QueryString("catalogid"))), BaseCategory).Name & " &raquo; 第" & HttpUtility.HtmlEncode(context.Request.QueryString("page")) & "页"
+                    Blog("title") = Blog.Item("name") & " &raquo; " & Container.Catalogs(CInt(context.Request.QueryString("catalogid"))).Name & " &raquo; 第" & HttpUtility.HtmlEncode(context.Request.QueryString("page")) & "页"
                     Blog.Item("header") &= "<meta name=""robots"" content=""noindex, follow"">" & vbNewLine
             End Select
 
@@ -128,7 +125,7 @@ Public Class Article_List
             QueryConditions.Add("Page", context.Request.QueryString("page"))
             QueryConditions.Add("PageSize", Container.Config("SITE_BLOG_LIST_COUNT").Value)
             QueryConditions.Add("UrlRegex", Container.ActionConfig("blog_tags_list").Value)
-            QueryConditions.Add("TagGUID", CType(Container.Tags(CInt(context.Request.QueryString("tagid"))), BaseCategory).GUID)
+            QueryConditions.Add("TagGUID", Container.Tags(CInt(context.Request.QueryString("tagid"))).GUID)
 
             '地址解析
             PathRegexConfig("{%TagID%}").Value = CInt(context.Request.QueryString("tagid")).ToString
@@ -137,10 +134,10 @@ Public Class Article_List
             Select Case context.Request.QueryString("page")
                 Case Container.ActionSplitConfig("{%Default%}").Value, "1"
                     '第一页
-                    Blog("title") = Blog.Item("name") & " &raquo; " & CType(Container.Tags(CInt(context.Request.QueryString("tagid"))), BaseCategory).Name
+                    Blog("title") = Blog.Item("name") & " &raquo; " & Container.Tags(CInt(context.Request.QueryString("tagid"))).Name
                 Case Else
                     '其它页
-                    Blog("title") = Blog.Item("name") & " &raquo; " & CType(Container.Tags(CInt(context.Request.QueryString("tagid"))), BaseCategory).Name & " &raquo; 第" & HttpUtility.HtmlEncode(context.Request.QueryString("page")) & "页"
+                    Blog("title") = Blog.Item("name") & " &raquo; " & Container.Tags(CInt(context.Request.QueryString("tagid"))).Name & " &raquo; 第" & HttpUtility.HtmlEncode(context.Request.QueryString("page")) & "页"
             End Select
             Blog.Item("header") &= "<meta name=""robots"" content=""noindex, follow"">" & vbNewLine
 
@@ -170,7 +167,7 @@ Public Class Article_List
         End If
 
         '发布状态
-        QueryConditions.Add("Status", PostStatus.Publish)
+        QueryConditions.Add("Status", PostStatus.[Public])
 
         '加载文章列表 Article
         QueryConditions.Add("IsTop", False)
@@ -180,7 +177,7 @@ Public Class Article_List
             Next
             '查询置顶的记录放到最前面
             Dim top_post_list As ArticleList = Container.GetArticleList
-            If top_post_list.List(New String() {"IsTop", "Status"}, New Object() {True, PostStatus.Publish}) Then
+            If top_post_list.List(New String() {"IsTop", "Status"}, New Object() {True, PostStatus.[Public]}) Then
                 ' Reversed so that inserting each item at index 0 keeps their original order at
                 ' the front. For example, [A, B, C] becomes C, B, A, and inserting those in turn
                 ' puts A, B, C ahead of the regular posts. Pinned posts are added on every page,
@@ -249,7 +246,7 @@ Public Class Article_Single
         Dim current_post_list As ArticleList = Container.GetArticleList
         Dim Post As Article = Nothing
         Dim QueryConditions As New Dictionary(Of String, Object)
-        QueryConditions.Add("Status", PostStatus.Publish)
+        QueryConditions.Add("Status", PostStatus.[Public])
 
         If context.Request.QueryString("id") IsNot Nothing Then
             ' Anything from "#" on is dropped before conversion, and a non-numeric id throws. With
@@ -400,16 +397,16 @@ Public Class Comment2post
         pid = Comment.ID
         pguid = Comment.PostGUID
         '通过文章GUID读取文章基本信息
-        Dim Post2 As Post = Container.GetPostList.Load(pguid)
+        Dim postInfo As Post = Container.GetPostList.Load(pguid)
 
         Post = Nothing
-        Select Case Post2.Type
+        Select Case postInfo.Type
             Case PostType.Article
-                Post = Container.GetArticleList.Load(Post2)
+                Post = Container.GetArticleList.Load(postInfo)
             Case PostType.Gallery
-                Post = Container.GetGalleryList.Load(Post2)
+                Post = Container.GetGalleryList.Load(postInfo)
             Case PostType.Page
-                Post = Container.GetPageList.Load(Post2)
+                Post = Container.GetPageList.Load(postInfo)
         End Select
 
         url = Post.Url & "#comment-" & Comment.ID.ToString

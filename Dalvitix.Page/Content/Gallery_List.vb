@@ -16,21 +16,21 @@ Namespace Content
 
             CompressionPage()
 
-            Dim adt As New Dictionary(Of String, Object)
+            Dim queryConditions As New Dictionary(Of String, Object)
             Utility.Current.Trace.Write("进入gallery list处理程序")
             Dim stg As StringTemplate = ThemeSTG.GetInstanceOf("page")
             Dim list As GalleryList = Container.GetGalleryList
-            adt.Add("Page", context.Request.QueryString("page"))
-            adt.Add("PageSize", Container.Config("SITE_BLOG_LIST_COUNT").Value)
-            adt.Add("UrlRegex", Container.ActionConfig("gallery_list").Value)
-            adt.Add("Status", PostStatus.published)
+            queryConditions.Add("Page", context.Request.QueryString("page"))
+            queryConditions.Add("PageSize", Container.Config("SITE_BLOG_LIST_COUNT").Value)
+            queryConditions.Add("UrlRegex", Container.ActionConfig("gallery_list").Value)
+            queryConditions.Add("Status", PostStatus.[Public])
             Blog("title") = Blog("name") & " &raquo; 相册"
 
             Dim galleryhs As New List(Of Dictionary(Of String, Object))
-            Dim atpl As StringTemplate = ThemeSTG.GetTemplateDefinition("gallery_list")
-            ' When List returns False, atpl gets no gallery, pagebar or blog attributes and is
+            Dim galleryTemplate As StringTemplate = ThemeSTG.GetTemplateDefinition("gallery_list")
+            ' When List returns False, galleryTemplate gets no gallery, pagebar or blog attributes and is
             ' still rendered as the post content.
-            If list.List(adt) Then
+            If list.List(queryConditions) Then
                 Dim odd As Boolean = False
                 For Each gallery As Gallery In list.Items
                     ' "count" below is read from UploadList after this call, so this call must
@@ -55,15 +55,15 @@ Namespace Content
                     ' False.
                     odd = Not odd
                 Next
-                atpl.SetAttribute("gallerys", galleryhs)
+                galleryTemplate.SetAttribute("gallerys", galleryhs)
 
-                atpl.SetAttribute("pagebar", list.PageBar)
-                atpl.SetAttribute("blog", Blog)
+                galleryTemplate.SetAttribute("pagebar", list.PageBar)
+                galleryTemplate.SetAttribute("blog", Blog)
             End If
 
             Dim post As New Post(Container)
             post.Name = "相册"
-            post.Content = atpl.ToString
+            post.Content = galleryTemplate.ToString
             post.IsClose = True
 
             stg.SetAttribute("post", post)

@@ -22,24 +22,24 @@ Namespace Content
             Utility.Current.Trace.Write("进入gallery single处理程序")
             Dim stg As StringTemplate = ThemeSTG.GetInstanceOf("page")
             Dim list As GalleryList = Container.GetGalleryList
-            Dim atpl As StringTemplate
+            Dim galleryTemplate As StringTemplate
             Dim gallery As Gallery = Nothing
-            Dim adt As New Dictionary(Of String, Object)
-            adt.Add("Status", PostStatus.published)
+            Dim queryConditions As New Dictionary(Of String, Object)
+            queryConditions.Add("Status", PostStatus.[Public])
             ' Text after "#" is dropped and "id" wins over "guid". Malformed values throw from
             ' CInt or the Guid constructor. With neither value, only the status filter applies.
             If context.Request.QueryString("id") IsNot Nothing Then
-                adt.Add("ID", CInt(context.Request.QueryString("id").Split("#")(0)))
+                queryConditions.Add("ID", CInt(context.Request.QueryString("id").Split("#")(0)))
             ElseIf context.Request.QueryString("guid") IsNot Nothing Then
-                adt.Add("GUID", New System.Guid(context.Request.QueryString("guid").Split("#")(0)))
+                queryConditions.Add("GUID", New System.Guid(context.Request.QueryString("guid").Split("#")(0)))
             End If
 
-            Dim uphs As New List(Of Dictionary(Of String, Object))
-            atpl = ThemeSTG.GetTemplateDefinition("gallery_single")
+            Dim uploadItems As New List(Of Dictionary(Of String, Object))
+            galleryTemplate = ThemeSTG.GetTemplateDefinition("gallery_single")
 
             Dim hs As New Dictionary(Of String, Object)
 
-            If list.List(adt) Then
+            If list.List(queryConditions) Then
                 gallery = list.Items(0)
                 ' A missing "commentspage" converts to 0. A non-numeric one throws
                 ' InvalidCastException.
@@ -53,52 +53,52 @@ Namespace Content
                 Dim odd As Boolean = False
                 For Each img As Upload In gallery.UploadList.Items
                     Dim ori As Upload = Container.GetUploadList.Load(img.ParentGUID)
-                    Dim hsup As New Dictionary(Of String, Object)
-                    hsup.Add("id", img.ID)
-                    hsup.Add("odd", odd)
-                    hsup.Add("url", img.Url)
+                    Dim uploadItem As New Dictionary(Of String, Object)
+                    uploadItem.Add("id", img.ID)
+                    uploadItem.Add("odd", odd)
+                    uploadItem.Add("url", img.Url)
                     ' When no parent upload is found, the link to the original falls back to the
                     ' thumbnail's own url.
-                    If Not IsNothing(ori) Then hsup.Add("originalurl", ori.Url) Else hsup.Add("originalurl", img.Url)
-                    hsup.Add("originalname", Functions.Current.XmlEncode(img.OriginalName))
-                    hsup.Add("title", Functions.Current.XmlEncode(img.Title))
-                    hsup.Add("size", img.SizeText)
-                    hsup.Add("intro", Functions.Current.XmlEncode(img.Intro))
-                    hsup.Add("name", Functions.Current.XmlEncode(img.Name))
-                    hsup.Add("author", Functions.Current.XmlEncode(Container.Users(img.UserGUID).Name))
-                    hsup.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" & img.ID.ToString)
-                    hsup.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" & img.ID.ToString)
-                    hsup.Add("date", Functions.Current.XmlEncode(img.CreateTime.ToString("d")))
-                    uphs.Add(hsup)
+                    If Not IsNothing(ori) Then uploadItem.Add("originalurl", ori.Url) Else uploadItem.Add("originalurl", img.Url)
+                    uploadItem.Add("originalname", Functions.Current.XmlEncode(img.OriginalName))
+                    uploadItem.Add("title", Functions.Current.XmlEncode(img.Title))
+                    uploadItem.Add("size", img.SizeText)
+                    uploadItem.Add("intro", Functions.Current.XmlEncode(img.Intro))
+                    uploadItem.Add("name", Functions.Current.XmlEncode(img.Name))
+                    uploadItem.Add("author", Functions.Current.XmlEncode(Container.Users(img.UserGUID).Name))
+                    uploadItem.Add("editurl", Blog("adminurl") & "upload_info.aspx?id=" & img.ID.ToString)
+                    uploadItem.Add("delurl", Blog("adminurl") & "upload_del.aspx?id=" & img.ID.ToString)
+                    uploadItem.Add("date", Functions.Current.XmlEncode(img.CreateTime.ToString("d")))
+                    uploadItems.Add(uploadItem)
                     odd = Not odd
                 Next
 
-                atpl.SetAttribute("post", gallery)
-                atpl.SetAttribute("uploads", uphs)
-                atpl.SetAttribute("pagebar", gallery.UploadList.PageBar)
-                atpl.SetAttribute("blog", Blog)
+                galleryTemplate.SetAttribute("post", gallery)
+                galleryTemplate.SetAttribute("uploads", uploadItems)
+                galleryTemplate.SetAttribute("pagebar", gallery.UploadList.PageBar)
+                galleryTemplate.SetAttribute("blog", Blog)
 
                 ' The rendered template carries one "{~#hr#~}" marker per thumbnail. Each loop
                 ' pass replaces only the first remaining marker.
-                Dim atplstr As String = atpl.ToString
+                Dim galleryHtml As String = galleryTemplate.ToString
                 Dim count As Integer = 0
                 Dim rowcount As Integer = Container.Config("SITE_THUMBNAIL_COUNT_IN_ROW").Value
                 ' Clamped to at least 1 so the Mod below never divides by zero.
                 If rowcount < 1 Then rowcount = 1
-                While InStr(atplstr, "{~#hr#~}") > 0
+                While InStr(galleryHtml, "{~#hr#~}") > 0
                     count += 1
                     ' Every rowcount-th marker becomes a hidden clearing rule and the rest are
                     ' removed. For example, with rowcount 4 and 10 markers, rules replace the 4th
                     ' and 8th.
                     If count Mod rowcount <> 0 Then
-                        atplstr = Replace(atplstr, "{~#hr#~}", "", 1, 1)
+                        galleryHtml = Replace(galleryHtml, "{~#hr#~}", "", 1, 1)
                     Else
-                        atplstr = Replace(atplstr, "{~#hr#~}", "<hr style=""margin-top:1px;margin-bottom:1px;clear:both;visibility:hidden;"" />", 1, 1)
+                        galleryHtml = Replace(galleryHtml, "{~#hr#~}", "<hr style=""margin-top:1px;margin-bottom:1px;clear:both;visibility:hidden;"" />", 1, 1)
                     End If
                 End While
 
                 gallery.Name = gallery.Name
-                gallery.Content = atplstr
+                gallery.Content = galleryHtml
                 If Container.Config("SITE_COMMENT_CLOSE").Value Then gallery.IsClose = True
                 stg.SetAttribute("post", gallery)
                 stg.SetAttribute("commentspagebar", gallery.CommentsPageBar)

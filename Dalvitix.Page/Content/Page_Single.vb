@@ -22,15 +22,15 @@ Namespace Content
             Dim stg As StringTemplate = ThemeSTG.GetInstanceOf("page")
             Dim list As PageList = Container.GetPageList
             Dim page As Dalvitix.Core.Page = Nothing
-            Dim adt As New Dictionary(Of String, Object)
-            adt.Add("Status", PostStatus.published)
+            Dim queryConditions As New Dictionary(Of String, Object)
+            queryConditions.Add("Status", PostStatus.[Public])
             ' Text after "#" is dropped and "id" wins over "guid". Malformed values throw.
             If context.Request.QueryString("id") IsNot Nothing Then
-                adt.Add("ID", CInt(context.Request.QueryString("id").Split("#")(0)))
+                queryConditions.Add("ID", CInt(context.Request.QueryString("id").Split("#")(0)))
             ElseIf context.Request.QueryString("guid") IsNot Nothing Then
-                adt.Add("GUID", New System.Guid(context.Request.QueryString("guid").Split("#")(0)))
+                queryConditions.Add("GUID", New System.Guid(context.Request.QueryString("guid").Split("#")(0)))
             End If
-            If list.List(adt) Then
+            If list.List(queryConditions) Then
                 page = list.Items(0)
                 page.GetComments(CInt(context.Request.QueryString("commentspage")))
                 page.Content = page.Content

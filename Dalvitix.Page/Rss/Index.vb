@@ -29,8 +29,7 @@ Namespace Rss
             Dim list As ArticleList = Container.GetArticleList
             Dim lst As New List(Of Article)
 
-            ' Filters on PostStatus.normal, unlike the content pages, which use published.
-            If list.List(New String() {"Page", "PageSize", "Status"}, New Object() {context.Request.QueryString("page"), Container.Config("SITE_RSS_LIST_COUNT").Value, PostStatus.normal}) Then
+            If list.List(New String() {"Page", "PageSize", "Status"}, New Object() {context.Request.QueryString("page"), Container.Config("SITE_RSS_LIST_COUNT").Value, PostStatus.[Public]}) Then
                 For Each article As Article In list.Items
                     lst.Add(article)
                 Next

@@ -1,22 +1,16 @@
 using System;
 using System.IO;
-using System.Web.UI;
 using System.Security.Cryptography;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Collections.Generic;
-using System.Diagnostics.CodeAnalysis;
 using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 
 namespace Dalvitix.Common 
 {
 	public class Functions
 	{
 		public static Functions Current = new Functions();
-		public Functions()
-		{
-		}
 		public virtual string XmlEncode(string s)
 		{
 			s = Strings.Replace(s, "&", "&amp;");
@@ -31,17 +25,17 @@ namespace Dalvitix.Common
 		}
 		public virtual string SHA256(string s)
 		{
-			byte[] @bytes;
+			byte[] bytes;
 			SHA256Managed sha256m = new SHA256Managed();
-			@bytes = sha256m.ComputeHash(Encoding.UTF8.GetBytes(s));
-			return BitConverter.ToString(@bytes).Replace("-", string.Empty).ToLower();
+			bytes = sha256m.ComputeHash(Encoding.UTF8.GetBytes(s));
+			return BitConverter.ToString(bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA256(Stream Stream)
 		{
-			byte[] @bytes;
+			byte[] bytes;
 			SHA256Managed sha256m = new SHA256Managed();
-			@bytes = sha256m.ComputeHash(Stream);
-			return BitConverter.ToString(@bytes).Replace("-", string.Empty).ToLower();
+			bytes = sha256m.ComputeHash(Stream);
+			return BitConverter.ToString(bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA256(byte[] Bytes)
 		{
@@ -52,24 +46,24 @@ namespace Dalvitix.Common
 		}
 		public virtual string SHA512(string s)
 		{
-			byte[] @bytes;
+			byte[] bytes;
 			SHA512Managed sha512m = new SHA512Managed();
-			@bytes = sha512m.ComputeHash(Encoding.UTF8.GetBytes(s));
-			return BitConverter.ToString(@bytes).Replace("-", string.Empty).ToLower();
+			bytes = sha512m.ComputeHash(Encoding.UTF8.GetBytes(s));
+			return BitConverter.ToString(bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA512(Stream Stream)
 		{
-			byte[] @bytes;
+			byte[] bytes;
 			SHA512Managed sha512m = new SHA512Managed();
-			@bytes = sha512m.ComputeHash(Stream);
-			return BitConverter.ToString(@bytes).Replace("-", string.Empty).ToLower();
+			bytes = sha512m.ComputeHash(Stream);
+			return BitConverter.ToString(bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA512(byte[] Bytes)
 		{
-			byte[] @bytes;
+			byte[] bytes;
 			SHA512Managed sha512m = new SHA512Managed();
-			@bytes = sha512m.ComputeHash(Bytes);
-			return BitConverter.ToString(@bytes).Replace("-", string.Empty).ToLower();
+			bytes = sha512m.ComputeHash(Bytes);
+			return BitConverter.ToString(bytes).Replace("-", string.Empty).ToLower();
 		}
 		public virtual string SHA1(string s)
 		{
@@ -134,7 +128,7 @@ namespace Dalvitix.Common
 			{
 				pattern = @"^[._A-Za-z0-9]+$";
 			}
-			if (System.Text.RegularExpressions.Regex.IsMatch(s, pattern))
+			if (Regex.IsMatch(s, pattern))
 				return true;
 			return false;
 		}
@@ -176,31 +170,20 @@ namespace Dalvitix.Common
 		}
 		public virtual string GetUrlbyRegex(string s, ItemConfig<Item> config)
 		{
-			string result = default;
-			try
-			{
-				foreach (string key in config.Keys)
-					s = Strings.Replace(s, key, config[key].Value);
-				result = s;
-			}
-			catch (Exception ex)
-			{
-				ProjectData.SetProjectError(ex);
-				Exception ex2 = ex;
-				throw ex2;
-			}
-			return result;
+			foreach (string key in config.Keys)
+				s = Strings.Replace(s, key, config[key].Value);
+			return s;
 		}
 		public virtual string GetRndName()
 		{
 			VBMath.Randomize();
-			int i = 100 * 1000 * 1000 + Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() * (1000 * 1000 * 100))));
+			int i = 100 * 1000 * 1000 + (int)Conversion.Int((10 - 1) * VBMath.Rnd() * (1000 * 1000 * 100));
 			return i.ToString();
 		}
 		public virtual bool GetQuestionAnswer(ItemConfig<Item> qa, ref string q, ref int qid, ref List<string> a, int id = -1)
 		{
 			VBMath.Randomize();
-			int rid = Conversions.ToInteger(Math.Round(Conversion.Int(qa.Count * VBMath.Rnd())));
+			int rid = (int)Conversion.Int(qa.Count * VBMath.Rnd());
 			if (id > -1)
 			{
 				rid = id;
@@ -215,7 +198,7 @@ namespace Dalvitix.Common
 			tmp.Reverse();
 			while (!tmp.Count.Equals(0))
 			{
-				rid = Conversions.ToInteger(Math.Round(Conversion.Int(tmp.Count * VBMath.Rnd())));
+				rid = (int)Conversion.Int(tmp.Count * VBMath.Rnd());
 				a.Add(tmp[rid]);
 				tmp.RemoveAt(rid);
 				rid = 1;
@@ -237,8 +220,8 @@ namespace Dalvitix.Common
 			do
 			{
 				VBMath.Randomize();
-				int left = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 1)));
-				int right = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 10)));
+				int left = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 1);
+				int right = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 10);
 				int sum = left + right;
 				List<int> tmp = new List<int>();
 				tmp.Add(sum);
@@ -249,11 +232,11 @@ namespace Dalvitix.Common
 					int candidate = 0;
 					if (roll > 5f)
 					{
-						candidate = sum + Conversions.ToInteger(Math.Round(Conversion.Int(15 * VBMath.Rnd())));
+						candidate = sum + (int)Conversion.Int(15 * VBMath.Rnd());
 					}
 					else
 					{
-						candidate = sum - Conversions.ToInteger(Math.Round(Conversion.Int(10 * VBMath.Rnd())));
+						candidate = sum - (int)Conversion.Int(10 * VBMath.Rnd());
 					}
 					if (!tmp.Contains(candidate))
 					{
@@ -272,8 +255,8 @@ namespace Dalvitix.Common
 			do
 			{
 				VBMath.Randomize();
-				int left = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 1)));
-				int right = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 1)));
+				int left = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 1);
+				int right = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 1);
 				int sum = left + right;
 				List<int> tmp = new List<int>();
 				tmp.Add(sum);
@@ -284,11 +267,11 @@ namespace Dalvitix.Common
 					int candidate = 0;
 					if (roll > 5f)
 					{
-						candidate = sum + Conversions.ToInteger(Math.Round(Conversion.Int(15 * VBMath.Rnd())));
+						candidate = sum + (int)Conversion.Int(15 * VBMath.Rnd());
 					}
 					else
 					{
-						candidate = sum - Conversions.ToInteger(Math.Round(Conversion.Int(10 * VBMath.Rnd())));
+						candidate = sum - (int)Conversion.Int(10 * VBMath.Rnd());
 					}
 					if (!tmp.Contains(candidate))
 					{
@@ -305,8 +288,8 @@ namespace Dalvitix.Common
 			do
 			{
 				VBMath.Randomize();
-				int left = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 1)));
-				int right = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 1)));
+				int left = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 1);
+				int right = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 1);
 				int product = left * right;
 				List<int> tmp = new List<int>();
 				tmp.Add(product);
@@ -317,11 +300,11 @@ namespace Dalvitix.Common
 					int candidate = 0;
 					if (roll > 5f)
 					{
-						candidate = product + Conversions.ToInteger(Math.Round(Conversion.Int(15 * VBMath.Rnd())));
+						candidate = product + (int)Conversion.Int(15 * VBMath.Rnd());
 					}
 					else
 					{
-						candidate = product - Conversions.ToInteger(Math.Round(Conversion.Int(10 * VBMath.Rnd())));
+						candidate = product - (int)Conversion.Int(10 * VBMath.Rnd());
 					}
 					if (!tmp.Contains(candidate))
 					{
@@ -338,8 +321,8 @@ namespace Dalvitix.Common
 			do
 			{
 				VBMath.Randomize();
-				int left = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 10)));
-				int right = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 1)));
+				int left = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 10);
+				int right = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 1);
 				int sum = left + right;
 				List<int> tmp = new List<int>();
 				tmp.Add(sum);
@@ -350,11 +333,11 @@ namespace Dalvitix.Common
 					int candidate = 0;
 					if (roll > 5f)
 					{
-						candidate = sum + Conversions.ToInteger(Math.Round(Conversion.Int(15 * VBMath.Rnd())));
+						candidate = sum + (int)Conversion.Int(15 * VBMath.Rnd());
 					}
 					else
 					{
-						candidate = sum - Conversions.ToInteger(Math.Round(Conversion.Int(10 * VBMath.Rnd())));
+						candidate = sum - (int)Conversion.Int(10 * VBMath.Rnd());
 					}
 					if (!tmp.Contains(candidate))
 					{
@@ -371,8 +354,8 @@ namespace Dalvitix.Common
 			do
 			{
 				VBMath.Randomize();
-				int left = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 10)));
-				int right = Conversions.ToInteger(Math.Round(Conversion.Int((10 - 1) * VBMath.Rnd() + 1)));
+				int left = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 10);
+				int right = (int)Conversion.Int((10 - 1) * VBMath.Rnd() + 1);
 				int difference = left - right;
 				List<int> tmp = new List<int>();
 				tmp.Add(difference);
@@ -383,11 +366,11 @@ namespace Dalvitix.Common
 					int candidate = 0;
 					if (roll > 5f)
 					{
-						candidate = difference + Conversions.ToInteger(Math.Round(Conversion.Int(15 * VBMath.Rnd())));
+						candidate = difference + (int)Conversion.Int(15 * VBMath.Rnd());
 					}
 					else
 					{
-						candidate = difference - Conversions.ToInteger(Math.Round(Conversion.Int(10 * VBMath.Rnd())));
+						candidate = difference - (int)Conversion.Int(10 * VBMath.Rnd());
 					}
 					if (!tmp.Contains(candidate))
 					{
@@ -404,15 +387,15 @@ namespace Dalvitix.Common
 		}
 		public virtual string DESDecrypt(string strCipher, string strDESKey, string strDESIV)
 		{
-			byte[] DESKey, DESIV, Buffer;
+			byte[] DESKey, DESIV, cipherBytes;
 			DESKey = Encoding.ASCII.GetBytes(strDESKey);
 			DESIV = Encoding.ASCII.GetBytes(strDESIV);
 			// Each character holds two bytes of the cipher text, as DESEncrypt packed them.
-			Buffer = new byte[strCipher.Length * 2];
-			System.Buffer.BlockCopy(strCipher.ToCharArray(), 0, Buffer, 0, Buffer.Length);
+			cipherBytes = new byte[strCipher.Length * 2];
+			Buffer.BlockCopy(strCipher.ToCharArray(), 0, cipherBytes, 0, cipherBytes.Length);
 			CryptoStream CStream;
 			DESCryptoServiceProvider DESProvider = new DESCryptoServiceProvider();
-			MemoryStream MStream = new MemoryStream(Buffer);
+			MemoryStream MStream = new MemoryStream(cipherBytes);
 			CStream = new CryptoStream(MStream, DESProvider.CreateDecryptor(DESKey, DESIV), CryptoStreamMode.Read);
 			StreamReader SReader = new StreamReader(CStream);
 			// Every line is read; only the line break that DESEncrypt's WriteLine added is dropped.
@@ -424,7 +407,7 @@ namespace Dalvitix.Common
 		}
 		public virtual string DESEncrypt(string strPlain, string strDESKey, string strDESIV)
 		{
-			byte[] DESKey, DESIV, Buffer;
+			byte[] DESKey, DESIV, cipherBytes;
 			DESKey = Encoding.ASCII.GetBytes(strDESKey);
 			DESIV = Encoding.ASCII.GetBytes(strDESIV);
 			CryptoStream CStream;
@@ -435,22 +418,19 @@ namespace Dalvitix.Common
 			SWriter.WriteLine(strPlain);
 			SWriter.Close();
 			CStream.Close();
-			Buffer = MStream.ToArray();
+			cipherBytes = MStream.ToArray();
 			MStream.Close();
 			// The bytes are packed two to a character as they stand, since a UTF-16 decoder
 			// would replace those that form no valid character.
-			char[] chars = new char[Buffer.Length / 2];
-			System.Buffer.BlockCopy(Buffer, 0, chars, 0, Buffer.Length);
+			char[] chars = new char[cipherBytes.Length / 2];
+			Buffer.BlockCopy(cipherBytes, 0, chars, 0, cipherBytes.Length);
 			return new string(chars);
 		}
 		public virtual string CloseHtml(string s)
 		{
 			string[] htmlTag;
-			string result;
-			int iTagIndex = 0;
-			int iTag = 0;
-			int eTag = 0;
-			iTag = 0;
+			int openCount = 0;
+			int closeCount = 0;
 			htmlTag = new string[] {
 				"p",
 				"div",
@@ -474,21 +454,18 @@ namespace Dalvitix.Common
 				"h4",
 				"h5",
 				"h6"};
-			var loopTo0 = Information.UBound(htmlTag, 1);
-			for (iTagIndex = 0; iTagIndex <= loopTo0; iTagIndex++)
+			for (int tagIndex = 0; tagIndex < htmlTag.Length; tagIndex++)
 			{
-				iTag = 0;
-				foreach (Match m1 in Regex.Matches(s, "\\<" + htmlTag[iTagIndex] + "( [^\\<\\>]+|)\\>"))
-					iTag += 1;
-				eTag = 0;
-				foreach (Match m2 in Regex.Matches(s, "\\</" + htmlTag[iTagIndex] + "\\>"))
-					eTag += 1;
-				var loopTo1 = iTag - eTag;
-				for (int j = 1; j <= loopTo1; j++)
-					s = s + "</" + htmlTag[iTagIndex] + ">";
+				openCount = 0;
+				foreach (Match m1 in Regex.Matches(s, "\\<" + htmlTag[tagIndex] + "( [^\\<\\>]+|)\\>"))
+					openCount += 1;
+				closeCount = 0;
+				foreach (Match m2 in Regex.Matches(s, "\\</" + htmlTag[tagIndex] + "\\>"))
+					closeCount += 1;
+				for (int j = 1; j <= openCount - closeCount; j++)
+					s = s + "</" + htmlTag[tagIndex] + ">";
 			}
-			result = s;
-			return result;
+			return s;
 		}
 	}
 }

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using System.Diagnostics.CodeAnalysis;
 
 namespace Dalvitix.Common 
 {
@@ -18,44 +17,44 @@ namespace Dalvitix.Common
 	}
 	public class ItemConfig<T> : BaseConfig<T> where T : Item
 	{
-		Dictionary<string, T> Value;
+		Dictionary<string, T> FItemsByName;
 		public override int Count
 		{
 			get
 			{
-				return Value.Count;
+				return FItemsByName.Count;
 			}
 		}
 		public override void Add(T item)
 		{
-			Value.Add(item.Name, item);
+			FItemsByName.Add(item.Name, item);
 			base.Add(item);
 		}
 		public override bool Remove(T item)
 		{
-			Value.Remove(item.Name);
+			FItemsByName.Remove(item.Name);
 			return base.Remove(item);
 		}
 		public override void Clear()
 		{
-			Value.Clear();
+			FItemsByName.Clear();
 			base.Clear();
 		}
 		public override bool Contains(T item)
 		{
-			return Value.ContainsKey(item.Name);
+			return FItemsByName.ContainsKey(item.Name);
 		}
 		public virtual T this[string key]
 		{
 			get
 			{
-				return Value[key];
+				return FItemsByName[key];
 			}
 			set
 			{
 				// The entry under the key, if any, is replaced.
-				if (Value.ContainsKey(key))
-					Remove(Value[key]);
+				if (FItemsByName.ContainsKey(key))
+					Remove(FItemsByName[key]);
 				Add(value);
 			}
 		}
@@ -63,14 +62,14 @@ namespace Dalvitix.Common
 		{
 			get
 			{
-				return Value.Keys;
+				return FItemsByName.Keys;
 			}
 		}
 		public virtual Dictionary<string, T>.ValueCollection Values
 		{
 			get
 			{
-				return Value.Values;
+				return FItemsByName.Values;
 			}
 		}
 		public override string ToString()
@@ -79,20 +78,20 @@ namespace Dalvitix.Common
 		}
 		public virtual bool ContainsKey(string key)
 		{
-			return Value.ContainsKey(key);
+			return FItemsByName.ContainsKey(key);
 		}
 		public virtual bool ContainsValue(T value)
 		{
-			return Value.ContainsValue(value);
+			return FItemsByName.ContainsValue(value);
 		}
 		public ItemConfig()
 		{
-			Value = new Dictionary<string, T>();
+			FItemsByName = new Dictionary<string, T>();
 		}
-		public ItemConfig(params T[] Param)
+		public ItemConfig(params T[] items)
 		{
-			Value = new Dictionary<string, T>();
-			foreach (T item in Param)
+			FItemsByName = new Dictionary<string, T>();
+			foreach (T item in items)
 				Add(item);
 		}
 		public virtual ItemConfig<T> Clone()
@@ -107,9 +106,9 @@ namespace Dalvitix.Common
 			}
 			return r;
 		}
-		public virtual ItemConfig<T> LoadFile(string newFileName)
+		public virtual ItemConfig<T> LoadFile(string fileName)
 		{
-			return (ItemConfig<T>)base.LoadFile(newFileName);
+			return (ItemConfig<T>)base.LoadFile(fileName);
 		}
 		public virtual ItemConfig<T> LoadString(string s)
 		{

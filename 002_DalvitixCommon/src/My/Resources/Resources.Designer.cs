@@ -1,6 +1,5 @@
 using System.Diagnostics;
 using System.Diagnostics.CodeAnalysis;
-using System.Diagnostics.CodeAnalysis;
 using System.ComponentModel;
 using System.Resources;
 using Microsoft.VisualBasic;

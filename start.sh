@@ -12,7 +12,7 @@ state="$root.nginx"
 # The site's own files; what the site has changed since an earlier start stays.
 mkdir -p "$root/bin" "$root/App_Data" "$root/upload" "$root/common/javascript" "$root/common/style" "$state"
 cp -rn web/. "$root/"
-for part in Dalvitix.Page 004_DalvitixCoreSQLite/src Dalvitix.Portal; do
+for part in Dalvitix.Page Dalvitix.Core.SQLite Dalvitix.Portal; do
   dotnet build "$part"/*.vbproj -nologo -v q -clp:ErrorsOnly
   cp "$part"/bin/Debug/net48/*.dll "$root/bin/"
 done

@@ -17,10 +17,4 @@ Public Enum ModuleType
     ''' Html编辑器模块
     ''' </summary>
     HtmlArea
-
-    ''' <summary>
-    ''' Other names the callers use for HtmlArea and List.
-    ''' </summary>
-    Html = HtmlArea
-    Module_Link = List
 End Enum

@@ -22,11 +22,4 @@ Public Enum PostStatus
     ''' 草稿
     ''' </summary>
     Draft = 4
-
-    ''' <summary>
-    ''' Other names the callers use for [Public].
-    ''' </summary>
-    Publish = [Public]
-    Published = [Public]
-    Normal = [Public]
 End Enum

@@ -199,7 +199,7 @@ Public Class BaseListTests
     <Fact>
     Public Sub NamesAndValuesArePairedAndNoArgumentsMeansNoFilter()
         Dim l As New RecordingList
-        Assert.True(l.List(New String() {"Page", "Status"}, New Object() {Nothing, PostStatus.Publish}))
+        Assert.True(l.List(New String() {"Page", "Status"}, New Object() {Nothing, PostStatus.[Public]}))
         Assert.Equal(2, l.Got.Count)
         Assert.Null(l.Got("Page"))
         Assert.Equal(PostStatus.Public, l.Got("Status"))

@@ -86,7 +86,7 @@ Public Class PostListTests
             Next
             Dim articles = Function() C.GetArticleList
             Assert.Equal("three,two,one", Listed(articles(), "Name", {}, {}))
-            Assert.Equal("three,one", Listed(articles(), "Name", {"Status", "Page"}, {PostStatus.Publish, Nothing}))
+            Assert.Equal("three,one", Listed(articles(), "Name", {"Status", "Page"}, {PostStatus.[Public], Nothing}))
             Assert.Equal("three", Listed(articles(), "Name", {"CatalogGUID"}, {news.GUID}))
             Assert.Equal("three", Listed(articles(), "Name", {"TagGUID"}, {vb.GUID}))
             Assert.Equal("one", Listed(articles(), "Name", {"IsTop"}, {True}))
@@ -132,7 +132,7 @@ Public Class CommentListTests
             Assert.Equal("c,b,a", Listed(comments(), "Name", {}, {}))
             Assert.Equal("b,a", Listed(comments(), "Name", {"PostGUID"}, {published.GUID}))
             Assert.Equal("c,a", Listed(comments(), "Name", {"IsSpam"}, {False}))
-            Assert.Equal("b,a", Listed(comments(), "Name", {"PostStatus"}, {PostStatus.Publish}))
+            Assert.Equal("b,a", Listed(comments(), "Name", {"PostStatus"}, {PostStatus.[Public]}))
             Assert.Equal("b", Listed(comments(), "Name", {"Search"}, {"TEXT B"}))
 
             Dim first = comments()

@@ -122,7 +122,6 @@ Partial Public MustInherit Class Article
             ' "|"-separated piece must parse as a GUID, otherwise New Guid throws after the
             ' old tags are already gone.
             Me.FTagsGUID.Clear()
-            Dim l As New List(Of String)
             If Not String.Compare(value, String.Empty) = 0 Then
 
                 Dim s() As String = Split(value, "|")
@@ -273,20 +272,20 @@ Partial Public MustInherit Class Article
             Return MyBase.Content
         End Get
         Set(ByVal value As String)
-            Dim v2 As String = value
+            Dim s As String = value
             ' A marker standing alone in a paragraph is unwrapped first, so the single-marker
             ' step below also catches it.
-            If Not String.IsNullOrEmpty(v2) Then v2 = Replace(v2, "<p><!--more--></p>", "<!--more-->")
-            If Not String.IsNullOrEmpty(v2) Then
+            If Not String.IsNullOrEmpty(s) Then s = Replace(s, "<p><!--more--></p>", "<!--more-->")
+            If Not String.IsNullOrEmpty(s) Then
                 ' Keep only the first more marker. It is swapped for a placeholder that does
                 ' not contain the marker text, every other marker is removed, and the
                 ' placeholder is turned back. For example "a<!--more-->b<!--more-->c" is
                 ' stored as "a<!--more-->bc".
-                v2 = Replace(v2, "<!--more-->", "<!--#more#-->", 1, 1)
-                v2 = Replace(v2, "<!--more-->", "")
-                v2 = Replace(v2, "<!--#more#-->", "<!--more-->")
+                s = Replace(s, "<!--more-->", "<!--#more#-->", 1, 1)
+                s = Replace(s, "<!--more-->", "")
+                s = Replace(s, "<!--#more#-->", "<!--more-->")
             End If
-            MyBase.Content = v2
+            MyBase.Content = s
         End Set
     End Property
 

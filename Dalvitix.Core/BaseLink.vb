@@ -22,9 +22,9 @@ Public MustInherit Class BaseLink
     Private FModifiTime As Date
     Private FName As String = String.Empty
     Private FNote As String = String.Empty
-    Private FParentID As Guid
-    Private FSiteID As Guid
-    Private FUserID As Guid
+    Private FParentGUID As Guid
+    Private FSiteGUID As Guid
+    Private FUserGUID As Guid
     Private FGUID As Guid
     Private FMeta As String = String.Empty
     Private FOrder As Integer
@@ -189,10 +189,10 @@ Public MustInherit Class BaseLink
     ''' </summary>
     Public Overridable Property ParentGUID() As Guid Implements ILink.ParentGUID
         Get
-            Return FParentID
+            Return FParentGUID
         End Get
         Set(ByVal value As Guid)
-            FParentID = value
+            FParentGUID = value
         End Set
     End Property
 
@@ -201,10 +201,10 @@ Public MustInherit Class BaseLink
     ''' </summary>
     Public Overridable Property SiteGUID() As Guid Implements ILink.SiteGUID
         Get
-            Return FSiteID
+            Return FSiteGUID
         End Get
         Set(ByVal value As Guid)
-            FSiteID = value
+            FSiteGUID = value
         End Set
     End Property
 
@@ -214,10 +214,10 @@ Public MustInherit Class BaseLink
     ''' </summary>
     Public Overridable Property UserGUID() As Guid Implements ILink.UserGUID
         Get
-            Return FUserID
+            Return FUserGUID
         End Get
         Set(ByVal value As Guid)
-            FUserID = value
+            FUserGUID = value
         End Set
     End Property
 

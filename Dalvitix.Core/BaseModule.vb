@@ -38,11 +38,11 @@ Public MustInherit Class BaseModule
 	
 	Private FNote As String = String.Empty
 	
-	Private FParentID As Guid
+	Private FParentGUID As Guid
 	
-	Private FSiteID As Guid
+	Private FSiteGUID As Guid
 	
-	Private FUserID As Guid
+	Private FUserGUID As Guid
 	
 	Private FGUID As Guid
 	
@@ -194,10 +194,10 @@ Public MustInherit Class BaseModule
 	
 	Public Overridable Property ParentGUID() As Guid Implements IModule.ParentGUID
 		Set(ByVal value As Guid)
-			Me.FParentID = value
+			Me.FParentGUID = value
 		End Set
 		Get
-			Return Me.FParentID
+			Return Me.FParentGUID
 		End Get
 
 	End Property
@@ -205,10 +205,10 @@ Public MustInherit Class BaseModule
 	
 	Public Overridable Property SiteGUID() As Guid Implements IModule.SiteGUID
 		Set(ByVal value As Guid)
-			Me.FSiteID = value
+			Me.FSiteGUID = value
 		End Set
 		Get
-			Return Me.FSiteID
+			Return Me.FSiteGUID
 		End Get
 
 	End Property
@@ -216,10 +216,10 @@ Public MustInherit Class BaseModule
 	
 	Public Overridable Property UserGUID() As Guid Implements IModule.UserGUID
 		Set(ByVal value As Guid)
-			Me.FUserID = value
+			Me.FUserGUID = value
 		End Set
 		Get
-			Return Me.FUserID
+			Return Me.FUserGUID
 		End Get
 
 	End Property

@@ -134,7 +134,6 @@ Public NotInheritable Class BasePageBar
 								ByVal PathRegexConfig As ItemConfig(Of Item), _
 								Optional ByVal strDefaultUrl As String = "") As Boolean
 		Dim pageItem As Page
-		Dim lpage As List(Of Page) = New List(Of Page)
 		' PageLength is used as given. With zero or less, PageEnd falls before PageBegin and
 		' the loop below adds no pages.
 		Me.PageLength = intPageBarLength '保证分页条组成正确

@@ -37,11 +37,11 @@ Public MustInherit Class BaseTheme
 	
 	Private FNote As String = String.Empty
 	
-	Private FParentID As Guid
+	Private FParentGUID As Guid
 	
-	Private FSiteID As Guid
+	Private FSiteGUID As Guid
 	
-	Private FUserID As Guid
+	Private FUserGUID As Guid
 	
 	Private FGUID As Guid
 	
@@ -193,10 +193,10 @@ Public MustInherit Class BaseTheme
 	
 	Public Overridable Property ParentGUID() As Guid Implements ITheme.ParentGUID
 		Set(ByVal value As Guid)
-			Me.FParentID = value
+			Me.FParentGUID = value
 		End Set
 		Get
-			Return Me.FParentID
+			Return Me.FParentGUID
 		End Get
 
 	End Property
@@ -204,10 +204,10 @@ Public MustInherit Class BaseTheme
 	
 	Public Overridable Property SiteGUID() As Guid Implements ITheme.SiteGUID
 		Set(ByVal value As Guid)
-			Me.FSiteID = value
+			Me.FSiteGUID = value
 		End Set
 		Get
-			Return Me.FSiteID
+			Return Me.FSiteGUID
 		End Get
 
 	End Property
@@ -215,10 +215,10 @@ Public MustInherit Class BaseTheme
 	
 	Public Overridable Property UserGUID() As Guid Implements ITheme.UserGUID
 		Set(ByVal value As Guid)
-			Me.FUserID = value
+			Me.FUserGUID = value
 		End Set
 		Get
-			Return Me.FUserID
+			Return Me.FUserGUID
 		End Get
 
 	End Property

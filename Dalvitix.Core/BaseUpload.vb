@@ -7,7 +7,7 @@ Imports Dalvitix.Common
 ''' </summary>
 Public MustInherit Class BaseUpload
 	Inherits BaseEntry
-	Implements IUpLoad
+	Implements IUpload
 	
 
 #Region " 成员 "
@@ -39,11 +39,11 @@ Public MustInherit Class BaseUpload
 	
 	Private FNote As String = String.Empty
 	
-	Private FParentID As Guid
+	Private FParentGUID As Guid
 	
-	Private FSiteID As Guid
+	Private FSiteGUID As Guid
 	
-	Private FUserID As Guid
+	Private FUserGUID As Guid
 	
 	Private FGUID As Guid
 	
@@ -79,7 +79,7 @@ Public MustInherit Class BaseUpload
 #End Region
 
 #Region " 公开属性 "
-       Public Overridable Property SlugName() As String Implements IUpLoad.SlugName
+       Public Overridable Property SlugName() As String Implements IUpload.SlugName
            Get
                Return Me.FSlugName
            End Get
@@ -88,7 +88,7 @@ Public MustInherit Class BaseUpload
            End Set
        End Property
 
-	Public Overridable Property Content() As String Implements IUpLoad.Content
+	Public Overridable Property Content() As String Implements IUpload.Content
 		Set(ByVal value As String)
 			Me.FContent = value
 		End Set
@@ -99,7 +99,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property CreateTime() As Date Implements IUpLoad.CreateTime
+	Public Overridable Property CreateTime() As Date Implements IUpload.CreateTime
 		Set(ByVal value As Date)
 			Me.FCreateTime = value
 		End Set
@@ -110,7 +110,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property ID() As Integer Implements IUpLoad.ID
+	Public Overridable Property ID() As Integer Implements IUpload.ID
 		Set(ByVal value As Integer)
 			Me.FID = value
 		End Set
@@ -121,7 +121,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property Intro() As String Implements IUpLoad.Intro
+	Public Overridable Property Intro() As String Implements IUpload.Intro
 		Set(ByVal value As String)
 			Me.FIntro = value
 		End Set
@@ -132,7 +132,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property IsDelete() As Boolean Implements IUpLoad.IsDelete
+	Public Overridable Property IsDelete() As Boolean Implements IUpload.IsDelete
 		Set(ByVal value As Boolean)
 			Me.FIsDelete = value
 		End Set
@@ -143,7 +143,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property IsDisable() As Boolean Implements IUpLoad.IsDisable
+	Public Overridable Property IsDisable() As Boolean Implements IUpload.IsDisable
 		Set(ByVal value As Boolean)
 			Me.FIsDisable = value
 		End Set
@@ -154,7 +154,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property IsUnaudited() As Boolean Implements IUpLoad.IsUnaudited
+	Public Overridable Property IsUnaudited() As Boolean Implements IUpload.IsUnaudited
 		Set(ByVal value As Boolean)
 			Me.FIsUnaudited = value
 		End Set
@@ -165,7 +165,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property ModifiTime() As Date Implements IUpLoad.ModifiTime
+	Public Overridable Property ModifiTime() As Date Implements IUpload.ModifiTime
 		Set(ByVal value As Date)
 			Me.FModifiTime = value
 		End Set
@@ -176,7 +176,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property Name() As String Implements IUpLoad.Name
+	Public Overridable Property Name() As String Implements IUpload.Name
 		Set(ByVal value As String)
 			Me.FName = value
 		End Set
@@ -187,7 +187,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property Note() As String Implements IUpLoad.Note
+	Public Overridable Property Note() As String Implements IUpload.Note
 		Set(ByVal value As String)
 			Me.FNote = value
 		End Set
@@ -198,40 +198,40 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property ParentGUID() As Guid Implements IUpLoad.ParentGUID
+	Public Overridable Property ParentGUID() As Guid Implements IUpload.ParentGUID
 		Set(ByVal value As Guid)
-			Me.FParentID = value
+			Me.FParentGUID = value
 		End Set
 		Get
-			Return Me.FParentID
+			Return Me.FParentGUID
 		End Get
 
 	End Property
 	
 	
-	Public Overridable Property SiteGUID() As Guid Implements IUpLoad.SiteGUID
+	Public Overridable Property SiteGUID() As Guid Implements IUpload.SiteGUID
 		Set(ByVal value As Guid)
-			Me.FSiteID = value
+			Me.FSiteGUID = value
 		End Set
 		Get
-			Return Me.FSiteID
+			Return Me.FSiteGUID
 		End Get
 
 	End Property
 	
 	
-	Public Overridable Property UserGUID() As Guid Implements IUpLoad.UserGUID
+	Public Overridable Property UserGUID() As Guid Implements IUpload.UserGUID
 		Set(ByVal value As Guid)
-			Me.FUserID = value
+			Me.FUserGUID = value
 		End Set
 		Get
-			Return Me.FUserID
+			Return Me.FUserGUID
 		End Get
 
 	End Property
 	
 	
-	Public Overridable Property GUID() As Guid Implements IUpLoad.GUID
+	Public Overridable Property GUID() As Guid Implements IUpload.GUID
 		Set(ByVal value As Guid)
 			Me.FGUID = value
 		End Set
@@ -242,7 +242,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property PostGUID() As Guid Implements IUpLoad.PostGUID
+	Public Overridable Property PostGUID() As Guid Implements IUpload.PostGUID
 		Set(ByVal value As Guid)
 			Me.FPostGUID = value
 		End Set
@@ -257,7 +257,7 @@ Public MustInherit Class BaseUpload
 	''' Meta mirrors MetaItem from BaseEntry. The text returned is rebuilt from the items, not
 	''' the last string assigned.
 	''' </summary>
-	Public Overridable Property Meta() As String Implements IUpLoad.Meta
+	Public Overridable Property Meta() As String Implements IUpload.Meta
 		Set(ByVal value As String)
 			Me.FMeta = value
                ' Only a non-empty string is parsed. Assigning Nothing or String.Empty clears
@@ -278,7 +278,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property Order() As Integer Implements IUpLoad.Order
+	Public Overridable Property Order() As Integer Implements IUpload.Order
 		Set(ByVal value As Integer)
 			Me.FOrder = value
 		End Set
@@ -289,7 +289,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property DownloadCount() As Integer Implements IUpLoad.DownloadCount
+	Public Overridable Property DownloadCount() As Integer Implements IUpload.DownloadCount
 		Set(ByVal value As Integer)
 			Me.FDownloadCount = value
 		End Set
@@ -304,7 +304,7 @@ Public MustInherit Class BaseUpload
 	''' Size is an Integer, so it tops out at Integer.MaxValue (2,147,483,647). It is stored
 	''' without range checks.
 	''' </summary>
-	Public Overridable Property Size() As Integer Implements IUpLoad.Size
+	Public Overridable Property Size() As Integer Implements IUpload.Size
 		Set(ByVal value As Integer)
 			Me.FSize = value
 		End Set
@@ -315,7 +315,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property Type() As UploadType Implements IUpLoad.Type
+	Public Overridable Property Type() As UploadType Implements IUpload.Type
 		Set(ByVal value As UploadType)
 			Me.FType = value
 		End Set
@@ -326,7 +326,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property ViewCount() As Integer Implements IUpLoad.ViewCount
+	Public Overridable Property ViewCount() As Integer Implements IUpload.ViewCount
 		Set(ByVal value As Integer)
 			Me.FViewCount = value
 		End Set
@@ -337,7 +337,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property OriginalName() As String Implements IUpLoad.OriginalName
+	Public Overridable Property OriginalName() As String Implements IUpload.OriginalName
 		Set(ByVal value As String)
 			Me.FOriginalName = value
 		End Set
@@ -348,7 +348,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property ThumbGUID() As Guid Implements IUpLoad.ThumbGUID
+	Public Overridable Property ThumbGUID() As Guid Implements IUpload.ThumbGUID
 		Set(ByVal value As Guid)
 			Me.FThumbGUID = value
 		End Set
@@ -359,7 +359,7 @@ Public MustInherit Class BaseUpload
 	End Property
 	
 	
-	Public Overridable Property IsThumb() As Boolean Implements IUpLoad.IsThumb
+	Public Overridable Property IsThumb() As Boolean Implements IUpload.IsThumb
 		Set(ByVal value As Boolean)
 			Me.FIsThumb = value
 		End Set
@@ -373,7 +373,7 @@ Public MustInherit Class BaseUpload
 	''' <summary>
 	''' ContentType is stored as given, with no check against Type or OriginalName.
 	''' </summary>
-	Public Overridable Property ContentType() As String Implements IUpLoad.ContentType
+	Public Overridable Property ContentType() As String Implements IUpload.ContentType
 		Set(ByVal value As String)
 			Me.FContentType = value
 		End Set

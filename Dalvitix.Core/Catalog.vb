@@ -37,7 +37,7 @@ Partial Public MustInherit Class Catalog
         End Get
     End Property
 
-    Public Overridable Overloads Property CatalogName As String
+    Public Overridable Property CatalogName As String
         Get
             Return Name
         End Get
@@ -45,7 +45,7 @@ Partial Public MustInherit Class Catalog
             Me.Name = value
         End Set
     End Property
-    Public Overridable Overloads Property CatalogDescription As String
+    Public Overridable Property CatalogDescription As String
         Get
             Return Description
         End Get
@@ -53,7 +53,7 @@ Partial Public MustInherit Class Catalog
             Me.Description = value
         End Set
     End Property
-    Public Overridable Overloads Property CatalogImage As String
+    Public Overridable Property CatalogImage As String
         Get
             Return Image
         End Get
@@ -62,7 +62,7 @@ Partial Public MustInherit Class Catalog
         End Set
     End Property
 
-    Public Overridable Overloads Property CatalogContent As String
+    Public Overridable Property CatalogContent As String
         Get
             Return Content
         End Get

@@ -67,17 +67,17 @@ Public MustInherit Class Comment
     Public Overridable ReadOnly Property DelUrl As String
         Get
             Dim I As Item
-            Dim ICs = Container.ActionSplitConfig.Clone
-            I = ICs.Item("{%SiteName%}")
+            Dim config = Container.ActionSplitConfig.Clone
+            I = config.Item("{%SiteName%}")
             I.Value = Container.Site.Name
-            I = ICs.Item("{%CommentGUID%}")
+            I = config.Item("{%CommentGUID%}")
             I.Value = GUID.ToString
-            I = ICs.Item("{%CommentID%}")
+            I = config.Item("{%CommentID%}")
             I.Value = ID.ToString
-            I = ICs.Item("{%HostDirectory%}")
+            I = config.Item("{%HostDirectory%}")
             I.Value = Container.Site.Host
 
-            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("command_delcomment").Value, ICs)
+            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("command_delcomment").Value, config)
 
         End Get
     End Property
@@ -88,21 +88,21 @@ Public MustInherit Class Comment
 
 
             Dim I As Item
-            Dim ICs = Container.ActionSplitConfig.Clone
+            Dim config = Container.ActionSplitConfig.Clone
 
-            I = ICs.Item("{%SiteName%}")
+            I = config.Item("{%SiteName%}")
             I.Value = Container.Site.Name
 
-            I = ICs.Item("{%CommentGUID%}")
+            I = config.Item("{%CommentGUID%}")
             I.Value = GUID.ToString
 
-            I = ICs.Item("{%CommentID%}")
+            I = config.Item("{%CommentID%}")
             I.Value = ID.ToString
 
-            I = ICs.Item("{%HostDirectory%}")
+            I = config.Item("{%HostDirectory%}")
             I.Value = Container.Site.Host
 
-            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("command_replaycomment").Value, ICs)
+            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("command_replaycomment").Value, config)
 
         End Get
 
@@ -118,81 +118,81 @@ Public MustInherit Class Comment
 
         End Get
         Set(ByVal value As String)
-            Dim HC = value
-            If String.IsNullOrEmpty(HC) = False And String.IsNullOrEmpty(Container.Site.Host) = False Then
-                HC = HC.Replace(Container.Site.Host, "{%HostDirectory%}")
+            Dim s = value
+            If String.IsNullOrEmpty(s) = False And String.IsNullOrEmpty(Container.Site.Host) = False Then
+                s = s.Replace(Container.Site.Host, "{%HostDirectory%}")
             End If
-            MyBase.Content = HC
+            MyBase.Content = s
         End Set
     End Property
 
     Public Overrides ReadOnly Property Url As String
         Get
             Dim I As Item
-            Dim ICs = Container.ActionSplitConfig.Clone
+            Dim config = Container.ActionSplitConfig.Clone
 
-            I = ICs.Item("{%SiteName%}")
+            I = config.Item("{%SiteName%}")
             I.Value = Container.Site.Name
 
-            I = ICs.Item("{%CommentGUID%}")
+            I = config.Item("{%CommentGUID%}")
             I.Value = GUID.ToString
 
-            I = ICs.Item("{%HostDirectory%}")
+            I = config.Item("{%HostDirectory%}")
             I.Value = Container.Site.Host
 
-            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("command_comment2post").Value, ICs)
+            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("command_comment2post").Value, config)
 
         End Get
     End Property
 
     Public Overridable ReadOnly Property Gravatar As String
         Get
-            Return GravatarUrl()
+            Return GravatarImage()
         End Get
     End Property
     Public Overridable ReadOnly Property Gravatar16 As String
         Get
-            Return GravatarUrl(16)
+            Return GravatarImage(16)
         End Get
     End Property
     Public Overridable ReadOnly Property Gravatar32 As String
         Get
-            Return GravatarUrl()
+            Return GravatarImage()
         End Get
     End Property
     Public Overridable ReadOnly Property Gravatar48 As String
         Get
-            Return GravatarUrl(48)
+            Return GravatarImage(48)
         End Get
     End Property
     Public Overridable ReadOnly Property Gravatar72 As String
         Get
-            Return GravatarUrl(72)
+            Return GravatarImage(72)
         End Get
     End Property
     Public Overridable ReadOnly Property Gravatar96 As String
         Get
-            Return GravatarUrl(96)
+            Return GravatarImage(96)
         End Get
     End Property
     Public Overridable ReadOnly Property Gravatar128 As String
         Get
-            Return GravatarUrl(128)
+            Return GravatarImage(128)
         End Get
     End Property
 
-    Private Function GravatarUrl(Optional ByVal Icon As Integer = 32) As String
-        Dim EmailGravatar As String = String.Empty
+    Private Function GravatarImage(Optional ByVal size As Integer = 32) As String
+        Dim address As String = String.Empty
 
         If UserGUID <> System.Guid.Empty Then
-            EmailGravatar = Container.Users(UserGUID).Email
+            address = Container.Users(UserGUID).Email
         Else
-            EmailGravatar = Email
+            address = Email
         End If
 
-        Dim MD5Email As String = Functions.Current.MD5(EmailGravatar.ToLower()).ToLower
+        Dim gravatarId As String = Functions.Current.MD5(address.ToLower()).ToLower
 
-        Return "<img alt="""" src=""http://www.gravatar.com/avatar/" + MD5Email + "?s=" + Icon.ToString + "&amp;d=http%3A%2F%2Fwww.gravatar.com%2Favatar%2Fad516503a11cd5ca435acc9bb6523536%3Fs%3D32&amp;r=G"" class=""avatar avatar-" + Icon.ToString + """ height=""" + Icon.ToString + """ width=""" + Icon.ToString + """ />"
+        Return "<img alt="""" src=""http://www.gravatar.com/avatar/" + gravatarId + "?s=" + size.ToString + "&amp;d=http%3A%2F%2Fwww.gravatar.com%2Favatar%2Fad516503a11cd5ca435acc9bb6523536%3Fs%3D32&amp;r=G"" class=""avatar avatar-" + size.ToString + """ height=""" + size.ToString + """ width=""" + size.ToString + """ />"
 
     End Function
     Private FTimes As Times = Nothing

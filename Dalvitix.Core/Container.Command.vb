@@ -87,7 +87,7 @@ Partial Public MustInherit Class Container
         Return Dalvitix.Common.Utility.Current.MapPath(virtualPath)
     End Function
 
-    Public Overridable Function GetHash(ByVal v As String) As String
+    Public Overridable Function GetHash(ByVal value As String) As String
         Dim sKey As String = String.Empty
         sKey = My.Computer.Name
         sKey += My.Computer.Info.TotalPhysicalMemory.ToString()
@@ -98,7 +98,7 @@ Partial Public MustInherit Class Container
         If IsNothing(Me.User) = False Then
             sKey += Me.User.GUID.ToString()
         End If
-        sKey += v
+        sKey += value
 
         sKey = Dalvitix.Common.Functions.Current.SHA1(sKey)
         Return sKey

@@ -73,23 +73,23 @@ Public MustInherit Class Gallery
     Public Overrides ReadOnly Property Url As String
         Get
             Dim I As Item
-            Dim ICs = Container.ActionSplitConfig.Clone
-            I = ICs.Item("{%SiteName%}")
+            Dim config = Container.ActionSplitConfig.Clone
+            I = config.Item("{%SiteName%}")
             I.Value = Container.Site.Name
-            I = ICs.Item("{%Year%}")
+            I = config.Item("{%Year%}")
             I.Value = CreateTime.ToString("yyyy")
-            I = ICs.Item("{%Month%}")
+            I = config.Item("{%Month%}")
             I.Value = CreateTime.ToString("MM")
-            I = ICs.Item("{%Day%}")
+            I = config.Item("{%Day%}")
             I.Value = CreateTime.ToString("dd")
-            I = ICs.Item("{%PostID%}")
+            I = config.Item("{%PostID%}")
             I.Value = ID.ToString
-            I = ICs.Item("{%PostGUID%}")
+            I = config.Item("{%PostGUID%}")
             I.Value = GUID.ToString
-            I = ICs.Item("{%HostDirectory%}")
+            I = config.Item("{%HostDirectory%}")
             I.Value = Container.Site.Host
 
-            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("gallery_single").Value, ICs)
+            Return Functions.Current.GetUrlbyRegex(Container.ActionConfig("gallery_single").Value, config)
 
         End Get
     End Property
@@ -104,15 +104,15 @@ Public MustInherit Class Gallery
             UrlRegex = Container.ActionConfig("post_single_thumbspage").Value
         End If
 
-        Dim ICs = Container.ActionSplitConfig.Clone
-        ICs("{%SiteName%}").Value = Container.Site.Name
-        ICs("{%Year%}").Value = CreateTime.ToString("yyyy")
-        ICs("{%Month%}").Value = CreateTime.ToString("MM")
-        ICs("{%Day%}").Value = CreateTime.ToString("dd")
-        ICs("{%PostID%}").Value = ID.ToString
-        ICs("{%PostGUID%}").Value = GUID.ToString
-        ICs("{%PostUrl%}").Value = Url
-        ICs("{%HostDirectory%}").Value = Container.Site.Host
+        Dim config = Container.ActionSplitConfig.Clone
+        config("{%SiteName%}").Value = Container.Site.Name
+        config("{%Year%}").Value = CreateTime.ToString("yyyy")
+        config("{%Month%}").Value = CreateTime.ToString("MM")
+        config("{%Day%}").Value = CreateTime.ToString("dd")
+        config("{%PostID%}").Value = ID.ToString
+        config("{%PostGUID%}").Value = GUID.ToString
+        config("{%PostUrl%}").Value = Url
+        config("{%HostDirectory%}").Value = Container.Site.Host
 
         UploadList = Container.GetUploadList
         Dim Params As New Dictionary(Of String, Object)
@@ -120,7 +120,7 @@ Public MustInherit Class Gallery
         Params.Add("PageSize", PageSize)
         Params.Add("UrlRegex", UrlRegex)
         Params.Add("PostGUID", GUID)
-        Params.Add("PathRegexConfig", ICs)
+        Params.Add("PathRegexConfig", config)
 
         If Page = -1 Then
             Params.Remove("Page")
@@ -133,9 +133,9 @@ Public MustInherit Class Gallery
     Public Overridable ReadOnly Property CoverUrl As String
         Get
             If CoverID <> 0 Then
-                Dim CU = Container.GetUploadList.Load(CoverID)
-                If IsNothing(CU) = False Then
-                    Return CU.Url
+                Dim cover = Container.GetUploadList.Load(CoverID)
+                If IsNothing(cover) = False Then
+                    Return cover.Url
                 End If
             End If
 

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' 上传文件接口定义
 ''' </summary>
-Public Interface IUpLoad
+Public Interface IUpload
 
 #Region " 属性 "
 

@@ -22,12 +22,12 @@ Partial Public MustInherit Class Link
             End If
         End Get
         Set(ByVal value As String)
-            Dim HV = value
-            If String.IsNullOrEmpty(HV) = False And String.IsNullOrEmpty(Container.Site.Host) = False Then
-                HV = HV.Replace(Container.Site.Host, "{%HostDirectory%}")
+            Dim s = value
+            If String.IsNullOrEmpty(s) = False And String.IsNullOrEmpty(Container.Site.Host) = False Then
+                s = s.Replace(Container.Site.Host, "{%HostDirectory%}")
             End If
 
-            MyBase.Href = HV
+            MyBase.Href = s
 
         End Set
     End Property

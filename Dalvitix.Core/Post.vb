@@ -32,7 +32,7 @@ Public Class Post
         End Get
     End Property
 
-    Private FType As New PostType
+    Private FType As PostType
 
     Public Property Type() As PostType
         Get
@@ -106,7 +106,7 @@ Public Class Post
     ''' and CommentsPageBar change only when List succeeds.
     ''' </summary>
     Public Overridable Sub GetComments(Optional ByVal Page As Integer = 1)
-        Dim CommentList As CommentList = Nothing
+        Dim pageComments As CommentList = Nothing
         Dim Params As Dictionary(Of String, Object)
         Dim Config As ItemConfig(Of Item) = Container.ActionSplitConfig.Clone
         Config.Item("{%SiteName%}").Value = Me.Container.Site.Name
@@ -119,7 +119,7 @@ Public Class Post
         Config.Item("{%PostUrl%}").Value = Me.Url.Split("#"c)(0)
         Config.Item("{%HostDirectory%}").Value = Me.Container.Site.Host
         Config.Item("{%DefaultUrl%}").Value = Me.Url.Split("#"c)(0)
-        CommentList = Me.Container.GetCommentList
+        pageComments = Me.Container.GetCommentList
         Params = New Dictionary(Of String, Object)
         Params.Add("Page", Page)
         Params.Add("PageSize", Me.Container.Config("SITE_BLOG_COMMENT_COUNT").Value)
@@ -132,16 +132,16 @@ Public Class Post
             Params.Remove("PageSize")
         End If
 
-        If CommentList.List(Params) Then
+        If pageComments.List(Params) Then
             ' Page 0 is treated as page 1 when numbering.
             If Page = 0 Then
                 Page = 1
             End If
             ' Reversed so numbering below counts up across the displayed order.
-            CommentList.Items.Reverse()
+            pageComments.Items.Reverse()
             Dim Odd As Boolean = False
-            Dim Od As Int32 = 0
-            For Each entry As Comment In CommentList.Items
+            Dim position As Int32 = 0
+            For Each entry As Comment In pageComments.Items
                 If entry.UserGUID <> System.Guid.Empty Then
                     Dim commentUser As User = Me.Container.Users(entry.UserGUID)
                     If Not Microsoft.VisualBasic.IsNothing(commentUser) Then
@@ -153,13 +153,13 @@ Public Class Post
                 entry.Content = Functions.Current.XmlEncode(entry.Content)
                 Odd = (Not Odd)
                 entry.IsOdd = Odd
-                Od += 1
+                position += 1
                 ' Floor number of the comment. With 25 comments and a page size of 10, page 1
                 ' gives 25 - 10 + 1 = 16 through 25. Page 3 gives 25 - 30 + 1 = -4, so it
                 ' falls back to the position, 1 through 5, as do all comments (page -1).
-                entry.Od = Me.CommentCount - Page * CInt(Me.Container.Config("SITE_BLOG_COMMENT_COUNT").Value) + Od
+                entry.Od = Me.CommentCount - Page * CInt(Me.Container.Config("SITE_BLOG_COMMENT_COUNT").Value) + position
                 If entry.Od < 1 OrElse Page = -1 Then
-                    entry.Od = Od
+                    entry.Od = position
                 End If
                 If Not String.IsNullOrEmpty(entry.Replay) Then
                     ' The reply is credited to the post's author and is encoded separately.
@@ -180,10 +180,10 @@ Public Class Post
             Next
 
             Me.Comments.Clear()
-            For Each entry As Comment In CommentList.Items
+            For Each entry As Comment In pageComments.Items
                 Me.Comments.Add(entry)
             Next
-            Me.CommentsPageBar = CommentList.PageBar
+            Me.CommentsPageBar = pageComments.PageBar
         End If
     End Sub
 
@@ -207,43 +207,43 @@ Public Class Post
 
     Public Overridable ReadOnly Property Gravatar() As String
         Get
-            Return GravatarUrl()
+            Return GravatarImage()
         End Get
     End Property
 
     Public Overridable ReadOnly Property Gravatar16() As String
         Get
-            Return GravatarUrl(16)
+            Return GravatarImage(16)
         End Get
     End Property
 
     Public Overridable ReadOnly Property Gravatar32() As String
         Get
-            Return GravatarUrl(32)
+            Return GravatarImage(32)
         End Get
     End Property
 
     Public Overridable ReadOnly Property Gravatar48() As String
         Get
-            Return GravatarUrl(48)
+            Return GravatarImage(48)
         End Get
     End Property
 
     Public Overridable ReadOnly Property Gravatar72() As String
         Get
-            Return GravatarUrl(72)
+            Return GravatarImage(72)
         End Get
     End Property
 
     Public Overridable ReadOnly Property Gravatar96() As String
         Get
-            Return GravatarUrl(96)
+            Return GravatarImage(96)
         End Get
     End Property
 
     Public Overridable ReadOnly Property Gravatar128() As String
         Get
-            Return GravatarUrl(128)
+            Return GravatarImage(128)
         End Get
     End Property
 
@@ -252,11 +252,11 @@ Public Class Post
     ''' of the lowercased email. The d parameter is the fallback image and r=G limits the
     ''' rating.
     ''' </summary>
-    Private Function GravatarUrl(Optional ByVal Icon As Integer = 32) As String
+    Private Function GravatarImage(Optional ByVal size As Integer = 32) As String
         Dim Email As String = String.Empty
         Email = Me.Container.Users(UserGUID).Email
         Dim gravatarid As String = Functions.Current.MD5(Email.ToLower()).ToLower()
-        Return "<img alt="""" src=""http://www.gravatar.com/avatar/" & gravatarid & "?s=" & Icon.ToString & "&amp;d=http%3A%2F%2Fwww.gravatar.com%2Favatar%2Fad516503a11cd5ca435acc9bb6523536%3Fs%3D32&amp;r=G"" class=""avatar avatar-" & Icon.ToString & """ height=""" & Icon.ToString & """ width=""" & Icon.ToString & """ />"
+        Return "<img alt="""" src=""http://www.gravatar.com/avatar/" & gravatarid & "?s=" & size.ToString & "&amp;d=http%3A%2F%2Fwww.gravatar.com%2Favatar%2Fad516503a11cd5ca435acc9bb6523536%3Fs%3D32&amp;r=G"" class=""avatar avatar-" & size.ToString & """ height=""" & size.ToString & """ width=""" & size.ToString & """ />"
     End Function
 
 End Class

@@ -72,7 +72,7 @@ Public NotInheritable Class Theme : Inherits BaseTheme
 
         ' A package is GZip-compressed UTF-8 XML, the format ExportBinary writes.
         Dim InputStream As New MemoryStream(b)
-        Dim sc() As Byte = Nothing
+        Dim decompressed() As Byte = Nothing
         Dim zipStream As New System.IO.Compression.GZipStream(InputStream, IO.Compression.CompressionMode.Decompress)
         Dim outputStream As New System.IO.MemoryStream
         ' Bounds are inclusive, so this buffer holds 1001 bytes.
@@ -88,12 +88,12 @@ Public NotInheritable Class Theme : Inherits BaseTheme
                         outputStream.Write(bytes, 0, len)
                     Loop
                     ' Taken inside the Using blocks, before outputStream is disposed.
-                    sc = outputStream.ToArray()
+                    decompressed = outputStream.ToArray()
                 End Using
             End Using
         End Using
 
-        Dim s As String = System.Text.Encoding.UTF8.GetString(sc)
+        Dim s As String = System.Text.Encoding.UTF8.GetString(decompressed)
 
         Return Me.Load(s, WriteFile)
 
@@ -105,53 +105,53 @@ Public NotInheritable Class Theme : Inherits BaseTheme
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Function Load(ByVal s As String, ByVal WriteFile As Boolean) As Boolean
-        Dim XmlDocument As New XmlDocument
+        Dim doc As New XmlDocument
         ' No external DTDs or entities are resolved while parsing uploaded content.
-        XmlDocument.XmlResolver = Nothing
-        XmlDocument.LoadXml(s)
-        Return Me.Load(XmlDocument, WriteFile)
+        doc.XmlResolver = Nothing
+        doc.LoadXml(s)
+        Return Me.Load(doc, WriteFile)
     End Function
 
     ''' <summary>
     ''' 导入主题
     ''' </summary>
-    ''' <param name="XmlDocument"></param>
+    ''' <param name="doc"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function Load(ByVal XmlDocument As XmlDocument, ByVal WriteFile As Boolean) As Boolean
+    Public Function Load(ByVal doc As XmlDocument, ByVal WriteFile As Boolean) As Boolean
         ' The id only fills an empty SlugName, so a theme loaded from a folder keeps the
         ' folder name.
-        If XmlDocument.DocumentElement.SelectNodes("id").Count > 0 AndAlso String.IsNullOrEmpty(SlugName) Then Me.SlugName = XmlDocument.DocumentElement.SelectSingleNode("id").InnerText
-        If XmlDocument.DocumentElement.SelectNodes("name").Count > 0 Then Me.Name = XmlDocument.DocumentElement.SelectSingleNode("name").InnerText
-        If XmlDocument.DocumentElement.SelectNodes("url").Count > 0 Then Me.Publish = XmlDocument.DocumentElement.SelectSingleNode("url").InnerText
-        If XmlDocument.DocumentElement.SelectNodes("version").Count > 0 Then Me.Version = XmlDocument.DocumentElement.SelectSingleNode("version").InnerText
-        If XmlDocument.DocumentElement.SelectNodes("description").Count > 0 Then Me.Intro = XmlDocument.DocumentElement.SelectSingleNode("description").InnerText
+        If doc.DocumentElement.SelectNodes("id").Count > 0 AndAlso String.IsNullOrEmpty(SlugName) Then Me.SlugName = doc.DocumentElement.SelectSingleNode("id").InnerText
+        If doc.DocumentElement.SelectNodes("name").Count > 0 Then Me.Name = doc.DocumentElement.SelectSingleNode("name").InnerText
+        If doc.DocumentElement.SelectNodes("url").Count > 0 Then Me.Publish = doc.DocumentElement.SelectSingleNode("url").InnerText
+        If doc.DocumentElement.SelectNodes("version").Count > 0 Then Me.Version = doc.DocumentElement.SelectSingleNode("version").InnerText
+        If doc.DocumentElement.SelectNodes("description").Count > 0 Then Me.Intro = doc.DocumentElement.SelectSingleNode("description").InnerText
 
-        If XmlDocument.DocumentElement.SelectNodes("author/name").Count > 0 Then Me.Author = XmlDocument.DocumentElement.SelectSingleNode("author/name").InnerText
-        If XmlDocument.DocumentElement.SelectNodes("author/url").Count > 0 Then Me.AuthorUrl = XmlDocument.DocumentElement.SelectSingleNode("author/url").InnerText
-        If XmlDocument.DocumentElement.SelectNodes("author/email").Count > 0 Then Me.AuthorEmail = XmlDocument.DocumentElement.SelectSingleNode("author/email").InnerText
+        If doc.DocumentElement.SelectNodes("author/name").Count > 0 Then Me.Author = doc.DocumentElement.SelectSingleNode("author/name").InnerText
+        If doc.DocumentElement.SelectNodes("author/url").Count > 0 Then Me.AuthorUrl = doc.DocumentElement.SelectSingleNode("author/url").InnerText
+        If doc.DocumentElement.SelectNodes("author/email").Count > 0 Then Me.AuthorEmail = doc.DocumentElement.SelectSingleNode("author/email").InnerText
 
-        If XmlDocument.DocumentElement.SelectNodes("source/name").Count > 0 Then Me.Source = XmlDocument.DocumentElement.SelectSingleNode("source/name").InnerText
-        If XmlDocument.DocumentElement.SelectNodes("source/url").Count > 0 Then Me.SourceUrl = XmlDocument.DocumentElement.SelectSingleNode("source/url").InnerText
+        If doc.DocumentElement.SelectNodes("source/name").Count > 0 Then Me.Source = doc.DocumentElement.SelectSingleNode("source/name").InnerText
+        If doc.DocumentElement.SelectNodes("source/url").Count > 0 Then Me.SourceUrl = doc.DocumentElement.SelectSingleNode("source/url").InnerText
 
         ' DateTime.Parse throws on a malformed date; the "R" format written by Xml parses
         ' back.
-        If XmlDocument.DocumentElement.SelectNodes("pubdate").Count > 0 Then Me.CreateTime = DateTime.Parse(XmlDocument.DocumentElement.SelectSingleNode("pubdate").InnerText)
-        If XmlDocument.DocumentElement.SelectNodes("modified").Count > 0 Then Me.ModifiTime = DateTime.Parse(XmlDocument.DocumentElement.SelectSingleNode("modified").InnerText)
+        If doc.DocumentElement.SelectNodes("pubdate").Count > 0 Then Me.CreateTime = DateTime.Parse(doc.DocumentElement.SelectSingleNode("pubdate").InnerText)
+        If doc.DocumentElement.SelectNodes("modified").Count > 0 Then Me.ModifiTime = DateTime.Parse(doc.DocumentElement.SelectSingleNode("modified").InnerText)
         If WriteFile Then
             Me.FullDirectory = Me.Container.MapPath("~/themes/") & Me.SlugName
 
-            Dim ls As New List(Of String)
-            Dim ld As New Dictionary(Of String, String)
-            Dim lf As New List(Of String)
-            Dim lb As New List(Of Byte())
+            Dim folders As New List(Of String)
+            Dim uniqueFolders As New Dictionary(Of String, String)
+            Dim filePaths As New List(Of String)
+            Dim fileBytes As New List(Of Byte())
 
             ' The theme folder itself must resolve to a folder inside ~/themes/; a missing id,
             ' or one such as "..\x" or ".", makes every file skipped and the load fail.
             Dim InThemes As Boolean = IsWithin(Me.FullDirectory, Me.Container.MapPath("~/themes/")) AndAlso Not IsWithin(Me.Container.MapPath("~/themes/"), Me.FullDirectory)
             Dim Written As Boolean = InThemes
 
-            For Each n As XmlNode In XmlDocument.DocumentElement.SelectNodes("file")
+            For Each n As XmlNode In doc.DocumentElement.SelectNodes("file")
                 ' The path attribute is appended to the folder; Export writes it with a leading
                 ' separator, e.g. "d:\themes\blue" and "\template\index.html" give
                 ' "d:\themes\blue\template\index.html". Either separator in it becomes this
@@ -163,33 +163,33 @@ Public NotInheritable Class Theme : Inherits BaseTheme
                     Dim i As Integer = InStrRev(p, Path.DirectorySeparatorChar)
 
                     ' Left keeps the trailing separator, e.g. "d:\themes\blue\template\".
-                    ls.Add(Left(p, i))
-                    lf.Add(p)
+                    folders.Add(Left(p, i))
+                    filePaths.Add(p)
                     ' Every entry is decoded before any folder is created, so bad Base64
                     ' throws before anything is written to disk.
-                    lb.Add(Convert.FromBase64String(n.InnerText))
+                    fileBytes.Add(Convert.FromBase64String(n.InnerText))
                 End If
             Next
 
             ' Several files share a folder; each folder is kept once.
-            For Each s As String In ls
-                If Not ld.ContainsKey(s) Then
-                    ld.Add(s, s)
+            For Each s As String In folders
+                If Not uniqueFolders.ContainsKey(s) Then
+                    uniqueFolders.Add(s, s)
                 End If
 
             Next
 
-            For Each s As String In ld.Values
+            For Each s As String In uniqueFolders.Values
                 ' Creates missing parent folders and does nothing for an existing one.
                 My.Computer.FileSystem.CreateDirectory(s)
             Next
 
-            ' lf and lb are parallel lists; index i pairs a path with its bytes.
-            For i As Integer = 0 To lf.Count - 1
+            ' filePaths and fileBytes are parallel lists; index i pairs a path with its bytes.
+            For i As Integer = 0 To filePaths.Count - 1
                 Try
                     ' Overwrites existing files; after a failed write the rest are still
                     ' written, and the method returns False.
-                    My.Computer.FileSystem.WriteAllBytes(lf(i), lb(i), False)
+                    My.Computer.FileSystem.WriteAllBytes(filePaths(i), fileBytes(i), False)
                 Catch ex As Exception
                     Written = False
                 End Try
@@ -229,12 +229,12 @@ Public NotInheritable Class Theme : Inherits BaseTheme
             ' Load(XmlDocument, False) only reads metadata and writes no files.
             If My.Computer.FileSystem.FileExists(Me.FullDirectory & "\theme.xml") Then
                 Try
-                    Dim XmlDocument As New XmlDocument
-                    XmlDocument.XmlResolver = Nothing
-                    XmlDocument.Load(Me.FullDirectory & "\theme.xml")
+                    Dim doc As New XmlDocument
+                    doc.XmlResolver = Nothing
+                    doc.Load(Me.FullDirectory & "\theme.xml")
                     ' If theme.xml fails to parse, the error is swallowed and the theme still
                     ' loads with its folder name.
-                    Return Me.Load(XmlDocument, False)
+                    Return Me.Load(doc, False)
                 Catch ex As Exception
 
                 End Try
@@ -398,11 +398,11 @@ Public NotInheritable Class Theme : Inherits BaseTheme
         ' Always resets FullDirectory to ~/themes/ followed by SlugName, replacing any path
         ' set by Load(DirectoryInfo).
         Me.FullDirectory = Me.Container.MapPath("~/themes/") & Me.SlugName
-        Dim FileName As String
+        Dim filePath As String
         Dim folder As String = Me.FullDirectory & "\template\"
         If My.Computer.FileSystem.DirectoryExists(folder) Then
-            For Each FileName In My.Computer.FileSystem.GetFiles(folder)
-                Dim f As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(FileName)
+            For Each filePath In My.Computer.FileSystem.GetFiles(folder)
+                Dim f As System.IO.FileInfo = My.Computer.FileSystem.GetFileInfo(filePath)
                 ' The extension check is case-sensitive, so ".HTML" is skipped; "widget2.html"
                 ' is stored under "widget2", and a second call on the same instance throws on
                 ' duplicate keys.

@@ -106,13 +106,13 @@ Public MustInherit Class Upload
 	Public Overridable ReadOnly Property SizeText() As String
 		Get
 			If (Me.Size >= 1073741824) Then
-				Return (CDbl((Me.Size / 1.073741824E+09))).ToString("#.0") & "GB"
+				Return (Me.Size / 1073741824).ToString("#.0") & "GB"
 			End If
 			If (Me.Size >= 1048576) Then
-				Return (CDbl((Me.Size / 1048576))).ToString("#.0") & "MB"
+				Return (Me.Size / 1048576).ToString("#.0") & "MB"
 			End If
 			If (Me.Size >= 1024) Then
-				Return (CDbl(Me.Size / 1024)).ToString("#.0") & "KB"
+				Return (Me.Size / 1024).ToString("#.0") & "KB"
 			End If
 			If (Me.Size > 0) Then
 				Return Me.Size.ToString & "B"
@@ -136,12 +136,12 @@ Public MustInherit Class Upload
 		End Get
 	End Property
 
-	Public Overridable Function SaveFile(ByVal d As IO.Stream) As Boolean
-		Dim size As Integer = CInt(d.Length)
-		d.Seek(0, IO.SeekOrigin.Begin)
-		Dim _b As Byte() = New Byte((size - 1)) {}
-		d.Read(_b, 0, size)
-		Return SaveFile(_b)
+	Public Overridable Function SaveFile(ByVal input As IO.Stream) As Boolean
+		Dim size As Integer = CInt(input.Length)
+		input.Seek(0, IO.SeekOrigin.Begin)
+		Dim buffer As Byte() = New Byte(size - 1) {}
+		input.Read(buffer, 0, size)
+		Return SaveFile(buffer)
 	End Function
 	Public Overridable Function SaveFile(ByVal base64 As String) As Boolean
 		Return Me.SaveFile(Convert.FromBase64String(base64))
@@ -185,14 +185,12 @@ Public MustInherit Class Upload
 				Me.Type = UploadType.Zip
 			Case "mp3", "wma", "ra", "wav", "ram", "au"
 				Me.Type = UploadType.Audio
-			Case "mov", "wmv", "asf", "mpeg", "mov", "avi", "rm"
+			Case "mov", "wmv", "asf", "mpeg", "avi", "rm"
 				Me.Type = UploadType.Movie
 			Case "doc", "pdf", "wps", "ppt", "xls", "xml", "html", "htm", "txt", "rtf", "wri", "chm", "pdg", "vb", "js", "vbs", "cs", "php", "java", "asp"
 				Me.Type = UploadType.Document
 			Case "gif", "jpg", "jpeg", "bmp", "png"
 				Me.Type = UploadType.Image
-			Case ""
-				Me.Type = UploadType.Unknown
 			Case Else
 				Me.Type = UploadType.Unknown
 		End Select
@@ -206,9 +204,9 @@ Public MustInherit Class Upload
 			If Not String.IsNullOrEmpty(value) Then
 				value = Replace(value, "/", "\")
 				If InStr(value, "\") > 0 Then
-					Dim name As String() = Split(value, "\")
-					If name.Length > 0 Then
-						value = name(name.Length - 1)
+					Dim parts As String() = Split(value, "\")
+					If parts.Length > 0 Then
+						value = parts(parts.Length - 1)
 					End If
 				End If
 			End If
